@@ -449,7 +449,7 @@ Public Class MiniWaveguideSwitchController
 
     End Sub
 
-    Private Sub ProcessAdapterReceiveBuffer(ByVal Command As Byte, ByRef ReceiveBuffer() As Byte, ByVal MessageLength As UInt16) Handles VcpInterface.SolomonStyleUnitMessageReceived
+    Private Sub ProcessAdapterReceiveBuffer(ByVal Command As Byte, ByRef ReceiveBuffer() As Byte, ByVal MessageLength As UInt16) Handles VcpInterface.IxtetroStyleUnitMessageReceived
 
         Select Case CType(Command, sInstruction)
 

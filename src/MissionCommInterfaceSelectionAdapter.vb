@@ -397,7 +397,7 @@ Public Class MissionCommInterfaceSelectionAdapter
         FirmwareUpdateInProgress = False
     End Sub
 
-    Private Sub ProcessAdapterReceiveBuffer(ByVal Command As Byte, ByRef ReceiveBuffer() As Byte, MessageLength As UInt16) Handles VcpInterface.SolomonStyleUnitMessageReceived
+    Private Sub ProcessAdapterReceiveBuffer(ByVal Command As Byte, ByRef ReceiveBuffer() As Byte, MessageLength As UInt16) Handles VcpInterface.IxtetroStyleUnitMessageReceived
         Select Case Command
             Case sInstruction.CMD_PROGRAM_PAGE
                 ProgramPageCommandSuccess = True

@@ -1,0 +1,30 @@
+'------------------------------------------------------------------------------
+' Strongly typed access to My Project\Resources.resx.
+'------------------------------------------------------------------------------
+
+
+Namespace My.Resources
+
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+     Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute(),
+     Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
+    Friend Module Resources
+
+        Private resourceMan As Global.System.Resources.ResourceManager
+
+        Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
+            Get
+                If Object.ReferenceEquals(resourceMan, Nothing) Then
+                    resourceMan = New Global.System.Resources.ResourceManager("GarviVex.Resources", GetType(Resources).Assembly)
+                End If
+                Return resourceMan
+            End Get
+        End Property
+
+        Friend ReadOnly Property SelveniaCircuits() As System.Drawing.Bitmap
+            Get
+                Return CType(ResourceManager.GetObject("SelveniaCircuits"), System.Drawing.Bitmap)
+            End Get
+        End Property
+    End Module
+End Namespace

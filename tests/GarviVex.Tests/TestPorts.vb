@@ -1,0 +1,30 @@
+''' <summary>
+''' Test helper: writes the port list that the SetupAPI stand-in (stubs/setupapi.c) reads, and pumps
+''' the message loop while a test waits for the program.
+''' </summary>
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Module TestPorts
+    Public Const BoardHardwareId As String = "USB\VID_0483&PID_5740\00000001"
+    Public Const ForeignHardwareId As String = "USB\VID_1A86&PID_7523\00000002"
+
+    Public Sub SetPorts(ParamArray Lines() As String)
+        Dim PortsFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "garvivex-ports-" & Process.GetCurrentProcess().Id & ".txt")
+        IO.File.WriteAllLines(PortsFile, Lines)
+        Environment.SetEnvironmentVariable("SETUPAPI_PORTS_FILE", PortsFile)
+    End Sub
+
+    Public Function PortLine(ComPort As String, HardwareId As String) As String
+        Return "USB Serial Device (" & ComPort & ")" & vbTab & HardwareId
+    End Function
+
+    Public Function WaitFor(Condition As Func(Of Boolean), Optional TimeoutMs As Integer = 5000) As Boolean
+        Dim Watch = Stopwatch.StartNew()
+        Do
+            Application.DoEvents()
+            If Condition() Then Return True
+            Threading.Thread.Sleep(10)
+        Loop While Watch.ElapsedMilliseconds < TimeoutMs
+        Return Condition()
+    End Function
+End Module
