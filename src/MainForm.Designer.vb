@@ -97,7 +97,6 @@ Partial Class MainForm
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.AutoSize = True
         Me.ClientSize = New System.Drawing.Size(402, 225)
         Me.Controls.Add(Me.MainControlPanel)
         Me.Controls.Add(Me.MainFormStatusStrip)

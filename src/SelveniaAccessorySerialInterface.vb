@@ -39,6 +39,10 @@ Public Class SelveniaAccessorySerialInterface
     Private WithEvents UnitSerialInterface As New IO.Ports.SerialPort
     Private WithEvents SerialDataProcessingTimer As New System.Timers.Timer
     Private BaudRate As Integer = 115200
+    ''' <summary>
+    ''' Mono never raises DataReceived, so there the 4 ms tick reads the port itself.
+    ''' </summary>
+    Private Shared ReadOnly RunsOnMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
 
 
 
@@ -77,8 +81,12 @@ Public Class SelveniaAccessorySerialInterface
 
 
         If UnitSerialInterface.IsOpen Then
-            UnitSerialInterface.DiscardInBuffer()
-            UnitSerialInterface.DiscardOutBuffer()
+            ' A port whose device is gone fails the discards, and it must still be closed.
+            Try
+                UnitSerialInterface.DiscardInBuffer()
+                UnitSerialInterface.DiscardOutBuffer()
+            Catch ex As Exception
+            End Try
             UnitSerialInterface.Close()
             ' Raised only if the port was open, so a second Close raises nothing.
             RaiseEvent InterfaceClosed(Me)
@@ -249,6 +257,12 @@ Public Class SelveniaAccessorySerialInterface
         End If
         InTimerTick = True
 
+        If RunsOnMono AndAlso UnitSerialInterface.IsOpen Then
+            Try
+                CommunicationInterface_DataReceived(UnitSerialInterface, Nothing)
+            Catch ex As Exception
+            End Try
+        End If
         IxtetroStyleUnitSerialBufferHandler()
         If IxtetroStyleUnitSerialCommunicationStateMachine = sSerialStateMachine.MessageAvailable Then
             ' ProcessingMessage makes the parser ignore new bytes while the event runs, because

@@ -5,8 +5,22 @@
  * file named by the environment variable SETUPAPI_PORTS_FILE, one port a line:
  *     <friendly name ending in "(COMn)"> TAB <hardware id>
  * No variable or no file: no ports.
+ *
+ * Loaded with LD_PRELOAD as well, it makes a pseudo-terminal behave like a Windows COM port for
+ * Mono's SerialPort: the modem-line ioctls (DTR, RTS) that a pty refuses succeed, and a second
+ * open, in this process, of a pty it already holds open fails with EBUSY until that one is closed.
  * Build: gcc -shared -fPIC -o libsetupapi.so setupapi.c -ldl
  */
+#define _GNU_SOURCE
+#include <dlfcn.h>
+#include <errno.h>
+#include <fcntl.h>
+#include <pthread.h>
+#include <stdarg.h>
+#include <sys/ioctl.h>
+#include <sys/stat.h>
+#include <sys/sysmacros.h>
+#include <unistd.h>
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
@@ -86,4 +100,105 @@ int SetupDiGetDeviceRegistryPropertyA(void *set, SP_DEVINFO_DATA *data, unsigned
 int SetupDiDestroyDeviceInfoList(void *set)
 {
     return 1;
+}
+
+/* ---- pseudo-terminals as COM ports (LD_PRELOAD) ---- */
+
+#define MAX_OPEN_PTYS 64
+
+static struct { int fd; dev_t device; } open_ptys[MAX_OPEN_PTYS];
+static int open_pty_count;
+static pthread_mutex_t open_ptys_lock = PTHREAD_MUTEX_INITIALIZER;
+
+/* Unix98 pty slaves have major numbers 136 to 143. */
+static int is_pty_device(dev_t device)
+{
+    return major(device) >= 136 && major(device) <= 143;
+}
+
+static int is_pty_fd(int fd)
+{
+    struct stat status;
+    return fstat(fd, &status) == 0 && S_ISCHR(status.st_mode) && is_pty_device(status.st_rdev);
+}
+
+int ioctl(int fd, unsigned long request, ...)
+{
+    static int (*real_ioctl)(int, unsigned long, void *);
+    va_list arguments;
+    void *argument;
+    va_start(arguments, request);
+    argument = va_arg(arguments, void *);
+    va_end(arguments);
+    if (!real_ioctl) real_ioctl = (int (*)(int, unsigned long, void *))dlsym(RTLD_NEXT, "ioctl");
+    if ((request == TIOCMGET || request == TIOCMSET || request == TIOCMBIS || request == TIOCMBIC) && is_pty_fd(fd)) {
+        if (request == TIOCMGET) *(int *)argument = TIOCM_DTR | TIOCM_RTS;
+        return 0;
+    }
+    return real_ioctl(fd, request, argument);
+}
+
+static int open_pty_once(int (*real_open)(const char *, int, ...), const char *path, int flags, mode_t mode)
+{
+    struct stat status;
+    int index, fd;
+    if (stat(path, &status) == 0 && S_ISCHR(status.st_mode) && is_pty_device(status.st_rdev)) {
+        pthread_mutex_lock(&open_ptys_lock);
+        for (index = 0; index < open_pty_count; index++) {
+            if (open_ptys[index].device == status.st_rdev) {
+                pthread_mutex_unlock(&open_ptys_lock);
+                errno = EBUSY;
+                return -1;
+            }
+        }
+        fd = real_open(path, flags, mode);
+        if (fd >= 0 && open_pty_count < MAX_OPEN_PTYS) {
+            open_ptys[open_pty_count].fd = fd;
+            open_ptys[open_pty_count].device = status.st_rdev;
+            open_pty_count++;
+        }
+        pthread_mutex_unlock(&open_ptys_lock);
+        return fd;
+    }
+    return real_open(path, flags, mode);
+}
+
+int open(const char *path, int flags, ...)
+{
+    static int (*real_open)(const char *, int, ...);
+    va_list arguments;
+    mode_t mode;
+    va_start(arguments, flags);
+    mode = (mode_t)va_arg(arguments, int);
+    va_end(arguments);
+    if (!real_open) real_open = (int (*)(const char *, int, ...))dlsym(RTLD_NEXT, "open");
+    return open_pty_once(real_open, path, flags, mode);
+}
+
+int open64(const char *path, int flags, ...)
+{
+    static int (*real_open64)(const char *, int, ...);
+    va_list arguments;
+    mode_t mode;
+    va_start(arguments, flags);
+    mode = (mode_t)va_arg(arguments, int);
+    va_end(arguments);
+    if (!real_open64) real_open64 = (int (*)(const char *, int, ...))dlsym(RTLD_NEXT, "open64");
+    return open_pty_once(real_open64, path, flags, mode);
+}
+
+int close(int fd)
+{
+    static int (*real_close)(int);
+    int index;
+    if (!real_close) real_close = (int (*)(int))dlsym(RTLD_NEXT, "close");
+    pthread_mutex_lock(&open_ptys_lock);
+    for (index = 0; index < open_pty_count; index++) {
+        if (open_ptys[index].fd == fd) {
+            open_ptys[index] = open_ptys[--open_pty_count];
+            break;
+        }
+    }
+    pthread_mutex_unlock(&open_ptys_lock);
+    return real_close(fd);
 }

@@ -13,18 +13,9 @@ Public Class StartTests
     <Fact>
     Public Sub StartWithNoPortsShowsTitleAndNoPanel()
         SetPorts()
-        Using Main As New GarviVex.MainForm
-            Main.Show()
+        Using Running As New RunningMainForm
+            Dim Main = Running.Main
             Assert.Equal("SelveniaCircuits - 20260810", Main.Text)
-            Assert.Empty(Main.MainControlPanel.Controls)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ForeignDeviceGetsNoPanel()
-        SetPorts(PortLine("COM3", ForeignHardwareId))
-        Using Main As New GarviVex.MainForm
-            Main.Show()
             Assert.Empty(Main.MainControlPanel.Controls)
         End Using
     End Sub

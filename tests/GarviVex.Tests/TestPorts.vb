@@ -28,3 +28,30 @@ Public Module TestPorts
         Return Condition()
     End Function
 End Module
+
+Public Module FormMessages
+    ''' <summary>Hands the form the WM_DEVICECHANGE / DBT_DEVNODES_CHANGED message Windows would send.</summary>
+    Public Sub SendDeviceChange(Target As Form)
+        Dim Message As Message = Message.Create(Target.Handle, &H219, New IntPtr(7), IntPtr.Zero)
+        GetType(Form).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, {Message})
+    End Sub
+
+    Public Function UnitControls(Main As GarviVex.MainForm) As List(Of Control)
+        Return Main.MainControlPanel.Controls.Cast(Of Control)().Select(Function(UnitPanel) UnitPanel.Controls(0)).ToList()
+    End Function
+End Module
+
+''' <summary>The main window as the program shows it; disposing it closes it, as its user would.</summary>
+Public Class RunningMainForm
+    Implements IDisposable
+    Public ReadOnly Main As New GarviVex.MainForm
+
+    Public Sub New()
+        Main.Show()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not Main.IsDisposed Then Main.Close()
+        Main.Dispose()
+    End Sub
+End Class

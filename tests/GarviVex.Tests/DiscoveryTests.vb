@@ -1,0 +1,68 @@
+Public Class DiscoveryTests
+
+    <Fact>
+    Public Sub EachBoardGetsOnePanelOfItsKindAndTheForeignDeviceNone()
+        Using Boards As New BoardStandIns
+            Boards.Start("if", "COM11", "IfAdapter")
+            Boards.Start("relay", "COM12", "Relays")
+            Boards.Start("switch", "COM13", "Switch")
+            Boards.Start("comm", "COM14", "MissionComm")
+            Boards.Start("comm", "COM15", "Foreign")
+            SetPorts(PortLine("COM11", BoardHardwareId), PortLine("COM12", BoardHardwareId), PortLine("COM13", BoardHardwareId),
+                     PortLine("COM14", BoardHardwareId), PortLine("COM15", ForeignHardwareId))
+            Using Running As New RunningMainForm
+                Dim Main = Running.Main
+                Dim Units = UnitControls(Main)
+                Assert.Equal({GetType(GarviVex.IFAdapterInterfaceControl), GetType(GarviVex.RelayController26),
+                              GetType(GarviVex.MiniWaveguideSwitchControl), GetType(GarviVex.MissionCommInterfaceSelectControl)},
+                             Units.Select(Function(Unit) Unit.GetType()))
+                Assert.False(Boards.Said("COM15", "link opened"))
+                Dim Titles = {"1:IfAdapter [COM11]", "2:Relays [COM12]", "3:Switch [COM13]", "4:MissionComm [COM14]"}
+                Assert.True(WaitFor(Function() Units.Select(Function(Unit) Unit.Controls(0).Text).SequenceEqual(Titles), 10000))
+                Assert.Equal({0, 170, 340, 510}, Units.Select(Function(Unit) Unit.Parent.Top))
+                Assert.True(Main.MainControlPanel.ClientSize.Height >= 4 * 170)
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DeviceChangePrunesAStoppedBoardAndAddsANewOneWithoutDoubling()
+        Using Boards As New BoardStandIns
+            Boards.Start("if", "COM21", "Leaving")
+            Boards.Start("comm", "COM22", "Staying")
+            SetPorts(PortLine("COM21", BoardHardwareId), PortLine("COM22", BoardHardwareId))
+            Using Running As New RunningMainForm
+                Dim Main = Running.Main
+                Assert.Equal(2, UnitControls(Main).Count)
+
+                Boards.StopBoard("COM21")
+                Dim Leaving = CType(UnitControls(Main)(0), GarviVex.IFAdapterInterfaceControl)
+                Assert.True(WaitFor(Function() Not Leaving.IsConnected()))
+                SendDeviceChange(Main)
+                Assert.True(WaitFor(Function() UnitControls(Main).Count = 1))
+                Assert.IsType(Of GarviVex.MissionCommInterfaceSelectControl)(UnitControls(Main)(0))
+
+                Boards.Start("switch", "COM23", "Arriving")
+                SetPorts(PortLine("COM22", BoardHardwareId), PortLine("COM23", BoardHardwareId))
+                SendDeviceChange(Main)
+                Assert.True(WaitFor(Function() UnitControls(Main).Count = 2))
+                Assert.IsType(Of GarviVex.MiniWaveguideSwitchControl)(UnitControls(Main)(1))
+                Assert.Equal(UnitControls(Main)(0).Parent.Height, UnitControls(Main)(1).Parent.Top)
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheWindowClosesEveryPort()
+        Using Boards As New BoardStandIns
+            Boards.Start("relay", "COM31", "One")
+            Boards.Start("switch", "COM32", "Two")
+            SetPorts(PortLine("COM31", BoardHardwareId), PortLine("COM32", BoardHardwareId))
+            Dim Main As New GarviVex.MainForm
+            Main.Show()
+            Assert.Equal(2, UnitControls(Main).Count)
+            Main.Close()
+            Assert.True(WaitFor(Function() Boards.Said("COM31", "link closed") AndAlso Boards.Said("COM32", "link closed")))
+        End Using
+    End Sub
+End Class
