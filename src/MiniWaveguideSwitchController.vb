@@ -525,6 +525,10 @@ Public Class MiniWaveguideSwitchController
                     Exit Sub
                 End If
 
+            ' The alias acknowledgement asks for the config again so the new alias is shown.
+            Case sInstruction.CMD_SET_ALIAS
+                VcpInterface.SendBinaryCommand(sInstruction.CMD_GET_CONFIG, Nothing, 0)
+
         End Select
 
     End Sub
