@@ -247,6 +247,11 @@ Public Class IfAdapterInterfaceClass
         MessageRetryTimer = Nothing
     End Sub
 
+    Private Sub MessageRetryTimer_Elapsed(sender As Object, e As Timers.ElapsedEventArgs) Handles MessageRetryTimer.Elapsed
+        ' Tells SendBinaryCommandWithRetry to send its command again.
+        RetrySerialCommunicationAction = True
+    End Sub
+
     Private Sub ApplicationFirmwareUpdateFromServer(ProjectId As Byte, ProjectSubId As Byte, Revision As Byte)
 
         If FirmwareUpdateInProgress Then Exit Sub 'If local variable FirmwareUpdateInProgress is set true, return program

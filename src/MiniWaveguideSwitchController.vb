@@ -324,6 +324,11 @@ Public Class MiniWaveguideSwitchController
         MessageRetryTimer.Enabled = True
     End Sub
 
+    Private Sub MessageRetryTimer_Elapsed(sender As Object, e As Timers.ElapsedEventArgs) Handles MessageRetryTimer.Elapsed
+        ' Tells SendBinaryCommandWithRetry to send its command again.
+        RetrySerialCommunicationAction = True
+    End Sub
+
     ''' <summary>
     ''' Blocks the caller and pumps messages until the receive handler sets FlagToCompareWith. That
     ''' flag is one of the Success fields passed by reference. The command goes out on the first

@@ -288,6 +288,11 @@ Public Class MissionCommInterfaceSelectionAdapter
     End Sub
 
 
+    Private Sub MessageRetryTimer_Elapsed(sender As Object, e As Timers.ElapsedEventArgs) Handles MessageRetryTimer.Elapsed
+        ' Tells SendBinaryCommandWithRetry to send its command again.
+        RetrySerialCommunicationAction = True
+    End Sub
+
     ''' <summary>
     ''' Sends Command once, then pumps messages until FlagToCompareWith is set by the receive
     ''' handler or ForcedClose is set. It sends again only when RetrySerialCommunicationAction

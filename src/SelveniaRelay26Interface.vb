@@ -265,6 +265,11 @@ Public Class SelveniaRelay26Interface
         MessageRetryTimer.Enabled = False
         MessageRetryTimer = Nothing
     End Sub
+    Private Sub MessageRetryTimer_Elapsed(sender As Object, e As Timers.ElapsedEventArgs) Handles MessageRetryTimer.Elapsed
+        ' Tells SendBinaryCommandWithRetry to send its command again.
+        RetrySerialCommunicationAction = True
+    End Sub
+
     Public Sub EnterBootloader()
         VcpInterface.SendBinaryCommand(CByte(sInstruction.CMD_ENTER_LOADER), Nothing, 0)
     End Sub
@@ -417,12 +422,13 @@ Public Class SelveniaRelay26Interface
                     RaiseEvent StatusUpdateReceived(Config.Status)
                 End If
             Case sInstruction.CMD_PROGRAM_PAGE
-
+                ProgramPageCommandSuccess = True
             Case sInstruction.CMD_EXIT_LOADER
-
+                ExitBootloaderCommandSuccess = True
             Case sInstruction.CMD_ENTER_LOADER
 
             Case sInstruction.CMD_PREPARE_SECTORS
+                PrepareFlashCommandSuccess = True
 
             Case sInstruction.CMD_SET_ALIAS
                 If (MessageLength = 2) Then  'Committing to flash

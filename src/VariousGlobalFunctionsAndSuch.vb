@@ -338,7 +338,7 @@ Module VariousGlobalFunctionsAndSuch
     Sub GetHexFileAndParseToBuffer(ByVal ProjectId As Byte, ByVal ProjectSubId As Byte, ByVal Revision As Byte, ByRef pBuffer() As Byte, BufferOffsetToSubtractOut As UInteger)
         Dim request As WebClient = New WebClient()
 
-        Dim url As String = "https://firmware.example/Firmware/Project" + ProjectId.ToString("X2") + "/Project" + ProjectId.ToString("X1") + ProjectSubId.ToString("X1") + Revision.ToString("X1") + ".hex"
+        Dim url As String = System.Configuration.ConfigurationManager.AppSettings("FirmwareServer") + "/Firmware/Project" + ProjectId.ToString("X2") + "/Project" + ProjectId.ToString("X1") + ProjectSubId.ToString("X1") + Revision.ToString("X1") + ".hex"
 
         MemSet(pBuffer, 255, pBuffer.Length)
         Dim Data As sSerialDownload

@@ -4,8 +4,13 @@
 ''' pseudo-terminal pair, links the host's end to the given COM name in the working directory,
 ''' parses the host's frames (STX, command, hex payload, ETX, XOR) and answers as the board would
 ''' (ACK, command, hex payload, ETX, XOR), using the adapter classes' own structure layouts.
+''' Its bootloader: CMD_ENTER_LOADER resets it (the link closes and comes back under the same name),
+''' it keeps the pages the program writes, and CMD_EXIT_LOADER resets it into its application with
+''' the date code of the version string written at 0x0800A000.
 ''' Usage: BoardStandIn if|attenuator|relay|switch|comm COMn alias YYYYMMDD [--subrevision=N]
-'''        [--fault]   (--fault: the switch's low drive voltage, the relay controller's fault bit)
+'''        [--fault] [--bootloader]
+'''        (--fault: the switch's low drive voltage, the relay controller's fault bit;
+'''         --bootloader: starts in the bootloader)
 ''' </summary>
 Imports System.Runtime.InteropServices
 
@@ -54,6 +59,10 @@ Module Program
     Private StatusType As Type
     ''' <summary>The board's config structure, byte for byte as CMD_GET_CONFIG sends it.</summary>
     Private Config() As Byte
+    Private Const FLASH_START As UInteger = &H8000000UI
+    Private Const VERSION_ADDRESS As UInteger = &H800A000UI
+    Private ReadOnly Flash(&H20000 - 1) As Byte
+    Private Link As Integer = 0
 
     Sub Main(Args() As String)
         Kind = Args(0).ToLowerInvariant()
@@ -105,6 +114,10 @@ Module Program
                 SetStatusField("AutomaticSwitchInterval", BitConverter.GetBytes(CUInt(60)))
         End Select
 
+        For Index = 0 To Flash.Length - 1
+            Flash(Index) = &HFF
+        Next
+        If Args.Contains("--bootloader") Then Config(1) = CByte(Config(1) Or &H40)
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() unlink(PortName)
         OpenLink()
         Serve()
@@ -151,14 +164,34 @@ Module Program
         tcsetattr(Master, 0, Termios)
         unlink(PortName)
         symlink(Marshal.PtrToStringAnsi(ptsname(Master)), PortName)
-        Console.WriteLine($"{Kind} board on {PortName}")
+        Console.WriteLine($"{Kind} board on {PortName}" & If(InBootloader(), " (bootloader)", ""))
+        Link += 1
+    End Sub
+
+    Private Function InBootloader() As Boolean
+        Return (Config(1) And &H40) <> 0
+    End Function
+
+    ''' <summary>A reset re-enumerates the board: its link closes and comes back under the same name.</summary>
+    Private Sub Reset(ToBootloader As Boolean)
+        Config(1) = CByte(If(ToBootloader, Config(1) Or &H40, Config(1) And Not &H40))
+        close(Master)
+        unlink(PortName)
+        Threading.Thread.Sleep(300)
+        OpenLink()
     End Sub
 
     Private Sub Serve()
         Dim Frame As New List(Of Byte)
         Dim LinkOpen As Boolean = False
         Dim Buffer(4095) As Byte
+        Dim ServedLink As Integer = Link
         Do
+            If ServedLink <> Link Then
+                ServedLink = Link
+                LinkOpen = False
+                Frame.Clear()
+            End If
             Dim Fds() As PollFd = {New PollFd With {.Fd = Master, .Events = POLLIN}}
             poll(Fds, 1, 100)
             If (Fds(0).Revents And POLLIN) <> 0 Then
@@ -205,7 +238,15 @@ Module Program
     End Sub
 
     Private Sub Execute(Command As Byte, Payload() As Byte)
+        If InBootloader() Then
+            ExecuteLoaderCommand(Command, Payload)
+            Return
+        End If
         Select Case Command
+            Case &H20
+                Console.WriteLine("enter bootloader")
+                Reset(True)
+                Return
             Case &H30
                 Reply(Command, Config)
                 Return
@@ -221,6 +262,31 @@ Module Program
                 If Not ExecuteKindCommand(Command, Payload) Then Return
         End Select
         Reply(Command, {0})
+    End Sub
+
+    ''' <summary>The bootloader: project id and flags only, sector preparation, pages, exit.</summary>
+    Private Sub ExecuteLoaderCommand(Command As Byte, Payload() As Byte)
+        Select Case Command
+            Case &H30
+                Reply(Command, {Config(0), Config(1)})
+            Case &H25
+                Console.WriteLine("prepare sectors")
+                Reply(Command, {0})
+            Case &H21
+                Dim Address As UInteger = BitConverter.ToUInt32(Payload, 0)
+                Array.Copy(Payload, 4, Flash, CInt(Address - FLASH_START), Payload.Length - 4)
+                Console.WriteLine($"program {Address:X8} {Payload.Length - 4}")
+                Reply(Command, {0})
+            Case &H22
+                Reply(Command, {0})
+                Dim Version As String = Text.Encoding.ASCII.GetString(Flash, CInt(VERSION_ADDRESS - FLASH_START), 12)
+                Using Hash = Security.Cryptography.SHA256.Create()
+                    Console.WriteLine("application flash sha256 " & BitConverter.ToString(Hash.ComputeHash(Flash, &H9800, Flash.Length - &H9800)).Replace("-", ""))
+                End Using
+                Console.WriteLine("application " & Version)
+                SetDateCode(Version)
+                Reset(False)
+        End Select
     End Sub
 
     ''' <summary>The set commands of each kind; False for a command the kind does not know.</summary>

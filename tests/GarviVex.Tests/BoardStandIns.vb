@@ -41,6 +41,12 @@ Public Class BoardStandIns
         End SyncLock
     End Function
 
+    Public Function Lines(ComPort As String, Start As String) As List(Of String)
+        SyncLock Output(ComPort)
+            Return Output(ComPort).Where(Function(Line) Line.StartsWith(Start)).ToList()
+        End SyncLock
+    End Function
+
     Public Sub StopBoard(ComPort As String)
         Boards(ComPort).Kill()
         Boards(ComPort).WaitForExit()

@@ -1,0 +1,48 @@
+Public Class FirmwareRulesTests
+
+    <Theory>
+    <InlineData("20260601A744", "20260101A744", True)>
+    <InlineData("20260101A744", "20260101A744", False)>
+    <InlineData("20251231A744", "20260101A744", False)>
+    <InlineData("20260601A644", "20260101A744", False)>
+    <InlineData("20260601A740", "20260101A744", False)>
+    <InlineData("20260601A704", "20260101A744", False)>
+    <InlineData("000000000000", "20260101A744", False)>
+    Public Sub CompareFirmwareToServerVersionOffersOnlyANewerImageOfTheSameProjectAndRevision(ServerVersion As String, UnitVersion As String, Newer As Boolean)
+        Assert.Equal(Newer, GarviVex.VariousGlobalFunctionsAndSuch.CompareFirmwareToServerVersion(ServerVersion, UnitVersion))
+    End Sub
+
+    <Fact>
+    Public Sub IntelHexDataLandsAtItsExtendedSegmentAndLinearAddress()
+        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "garvivex-hex-" & Process.GetCurrentProcess().Id)
+        IO.Directory.CreateDirectory(IO.Path.Combine(Folder, "Firmware", "Project7F"))
+        IO.File.WriteAllLines(IO.Path.Combine(Folder, "Firmware", "Project7F", "Project7F12.hex"), {
+            ":020000021000EC", ":02001000ABCD76",
+            ":020000020000FC", ":020000040001F9", ":02002000123498",
+            ":00000001FF"})
+        Using Server As New FirmwareServer(Folder)
+            Dim Image(&H20000 - 1) As Byte
+            GarviVex.VariousGlobalFunctionsAndSuch.GetHexFileAndParseToBuffer(&H7F, 1, 2, Image, 0)
+            Assert.Equal(1, Server.Requests("Project7F/Project7F12.hex"))
+            Assert.Equal(New Byte() {&HAB, &HCD}, Image.Skip(&H10010).Take(2).ToArray())
+            Assert.Equal(New Byte() {&H12, &H34}, Image.Skip(&H10020).Take(2).ToArray())
+            Assert.Equal(Image.Length - 4, Image.Count(Function(Value) Value = &HFF))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OnlyAFrameWhoseChecksumWouldBe17IsFlaggedAndOnlyAll0xFFPacketsAreSkipped()
+        ' STX, 0x16, "00", ETX xor to 0x17; a CMD_PROGRAM_PAGE frame never does (its checksum is
+        ' always 0x2X or 0x5X), so the programming loops never halve a packet in practice.
+        Assert.True(GarviVex.VariousGlobalFunctionsAndSuch.ChecksumComplicationCharactersPresent(&H16, CByte(0), 1))
+        Assert.False(GarviVex.VariousGlobalFunctionsAndSuch.ChecksumComplicationCharactersPresent(&H17, CByte(0), 1))
+        Dim Packet(63) As Byte
+        For Index = 0 To 63
+            Packet(Index) = &HFF
+        Next
+        Assert.True(GarviVex.VariousGlobalFunctionsAndSuch.IsAnAllFFFirmwarePacket(Packet, 64))
+        Packet(63) = 0
+        Assert.False(GarviVex.VariousGlobalFunctionsAndSuch.IsAnAllFFFirmwarePacket(Packet, 64))
+        Assert.True(GarviVex.VariousGlobalFunctionsAndSuch.IsAnAllFFFirmwarePacket(Packet, 63))
+    End Sub
+End Class
