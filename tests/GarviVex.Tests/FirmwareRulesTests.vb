@@ -1,5 +1,37 @@
 Public Class FirmwareRulesTests
 
+    <Fact>
+    Public Sub ABootloaderCommandLeftUnansweredIsSentAgain()
+        Using Server As New FirmwareServer, Pty As New TestPty("COM73")
+            Dim Adapter As New GarviVex.IfAdapterInterfaceClass
+            Adapter.Connect("COM73")
+            Dim Prepares As New List(Of Long)
+            Dim Clock = Stopwatch.StartNew()
+            Dim Board As New Windows.Forms.Timer With {.Interval = 20}
+            ' A board in its bootloader that lets the first CMD_PREPARE_SECTORS go unanswered.
+            AddHandler Board.Tick, Sub()
+                                       If Prepares.Count = 1 AndAlso Clock.ElapsedMilliseconds - Prepares(0) > 5000 Then Adapter.CloseComm()
+                                       Dim Bytes = Pty.ReadBytes(4096, 1)
+                                       For Each Start In Enumerable.Range(0, Bytes.Length).Where(Function(Index) Bytes(Index) = 2 AndAlso Index + 1 < Bytes.Length)
+                                           Dim Command As Byte = Bytes(Start + 1)
+                                           If Command = &H25 Then Prepares.Add(Clock.ElapsedMilliseconds)
+                                           If Command = &H30 Then
+                                               Pty.WriteBytes(SerialRulesTests.Framed(6, &H30, "A764").ToArray())
+                                           ElseIf (Command = &H25 AndAlso Prepares.Count > 1) OrElse Command = &H21 OrElse Command = &H22 Then
+                                               Pty.WriteBytes(SerialRulesTests.Framed(6, Command, "00").ToArray())
+                                           End If
+                                       Next
+                                   End Sub
+            Board.Start()
+            Assert.True(WaitFor(Function() Adapter.IsInBootloader()))
+            Adapter.CheckForFirmwareUpdate()
+            Board.Stop()
+            Assert.Equal(2, Prepares.Count)
+            Assert.InRange(Prepares(1) - Prepares(0), 1000, 3500)
+            Adapter.CloseComm()
+        End Using
+    End Sub
+
     <Theory>
     <InlineData("20260601A744", "20260101A744", True)>
     <InlineData("20260101A744", "20260101A744", False)>

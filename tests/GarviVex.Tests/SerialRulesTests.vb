@@ -9,7 +9,7 @@ Public Class SerialRulesTests
         End SyncLock
     End Sub
 
-    Private Shared Function Framed(Start As Byte, Command As Byte, HexPayload As String) As List(Of Byte)
+    Public Shared Function Framed(Start As Byte, Command As Byte, HexPayload As String) As List(Of Byte)
         Dim Frame As New List(Of Byte) From {Start, Command}
         Frame.AddRange(Encoding.ASCII.GetBytes(HexPayload))
         Frame.Add(3)

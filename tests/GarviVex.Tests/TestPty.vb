@@ -57,13 +57,13 @@ Public Class TestPty
         symlink(Marshal.PtrToStringAnsi(ptsname(Master)), LinkPath)
     End Sub
 
-    ''' <summary>Reads until Count bytes came or a second passed without any.</summary>
-    Public Function ReadBytes(Count As Integer) As Byte()
+    ''' <summary>Reads until Count bytes came or TimeoutMs passed without any.</summary>
+    Public Function ReadBytes(Count As Integer, Optional TimeoutMs As Integer = 1000) As Byte()
         Dim Received As New List(Of Byte)
         Dim Buffer(Count - 1) As Byte
         While Received.Count < Count
             Dim Fds() As PollFd = {New PollFd With {.Fd = Master, .Events = 1}}
-            If poll(Fds, 1, 1000) <= 0 OrElse (Fds(0).Revents And 1) = 0 Then Exit While
+            If poll(Fds, 1, TimeoutMs) <= 0 OrElse (Fds(0).Revents And 1) = 0 Then Exit While
             Dim Got As Integer = read(Master, Buffer, New IntPtr(Count - Received.Count)).ToInt32()
             If Got <= 0 Then Exit While
             Received.AddRange(Buffer.Take(Got))
