@@ -14,12 +14,12 @@
 ''' </summary>
 Imports System.Runtime.InteropServices
 
-Module Program
+Public Module Program
     Private Const STX As Byte = 2, ETX As Byte = 3, ACK As Byte = 6
-    Private Const POLLIN As Short = 1, POLLHUP As Short = 16
+    Public Const POLLIN As Short = 1, POLLHUP As Short = 16
 
     <StructLayout(LayoutKind.Sequential)>
-    Private Structure PollFd
+    Public Structure PollFd
         Public Fd As Integer
         Public Events As Short
         Public Revents As Short
@@ -39,13 +39,13 @@ Module Program
     End Function
     <DllImport("libc")> Private Function tcsetattr(Fd As Integer, Actions As Integer, Termios() As Byte) As Integer
     End Function
-    <DllImport("libc")> Private Function poll(<[In], Out> Fds() As PollFd, Count As UInteger, Timeout As Integer) As Integer
+    <DllImport("libc")> Public Function poll(<[In], Out> Fds() As PollFd, Count As UInteger, Timeout As Integer) As Integer
     End Function
-    <DllImport("libc")> Private Function read(Fd As Integer, Buffer() As Byte, Count As IntPtr) As IntPtr
+    <DllImport("libc")> Public Function read(Fd As Integer, Buffer() As Byte, Count As IntPtr) As IntPtr
     End Function
-    <DllImport("libc")> Private Function write(Fd As Integer, Buffer() As Byte, Count As IntPtr) As IntPtr
+    <DllImport("libc")> Public Function write(Fd As Integer, Buffer() As Byte, Count As IntPtr) As IntPtr
     End Function
-    <DllImport("libc")> Private Function close(Fd As Integer) As Integer
+    <DllImport("libc")> Public Function close(Fd As Integer) As Integer
     End Function
     <DllImport("libc")> Private Function symlink(Target As String, LinkPath As String) As Integer
     End Function
@@ -154,16 +154,22 @@ Module Program
     End Sub
 
     ''' <summary>Makes the pseudo-terminal pair and links its far end to the COM name.</summary>
-    Private Sub OpenLink()
-        Master = posix_openpt(&H102) ' O_RDWR Or O_NOCTTY
-        grantpt(Master)
-        unlockpt(Master)
+    ''' <summary>A raw pseudo-terminal pair whose far end is linked as LinkPath; returns the near end.</summary>
+    Public Function OpenPseudoTerminal(LinkPath As String) As Integer
+        Dim Near As Integer = posix_openpt(&H102) ' O_RDWR Or O_NOCTTY
+        grantpt(Near)
+        unlockpt(Near)
         Dim Termios(63) As Byte
-        tcgetattr(Master, Termios)
+        tcgetattr(Near, Termios)
         cfmakeraw(Termios)
-        tcsetattr(Master, 0, Termios)
-        unlink(PortName)
-        symlink(Marshal.PtrToStringAnsi(ptsname(Master)), PortName)
+        tcsetattr(Near, 0, Termios)
+        unlink(LinkPath)
+        symlink(Marshal.PtrToStringAnsi(ptsname(Near)), LinkPath)
+        Return Near
+    End Function
+
+    Private Sub OpenLink()
+        Master = OpenPseudoTerminal(PortName)
         Console.WriteLine($"{Kind} board on {PortName}" & If(InBootloader(), " (bootloader)", ""))
         Link += 1
     End Sub
