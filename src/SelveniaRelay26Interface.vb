@@ -265,6 +265,7 @@ Public Class SelveniaRelay26Interface
         MessageRetryTimer.Enabled = False
         MessageRetryTimer = Nothing
     End Sub
+
     Private Sub MessageRetryTimer_Elapsed(sender As Object, e As Timers.ElapsedEventArgs) Handles MessageRetryTimer.Elapsed
         ' Tells SendBinaryCommandWithRetry to send its command again.
         RetrySerialCommunicationAction = True

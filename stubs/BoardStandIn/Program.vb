@@ -153,7 +153,6 @@ Public Module Program
         Config(Offset) = CByte(If(IsSet, Config(Offset) Or (1 << Bit), Config(Offset) And Not (1 << Bit)))
     End Sub
 
-    ''' <summary>Makes the pseudo-terminal pair and links its far end to the COM name.</summary>
     ''' <summary>A raw pseudo-terminal pair whose far end is linked as LinkPath; returns the near end.</summary>
     Public Function OpenPseudoTerminal(LinkPath As String) As Integer
         Dim Near As Integer = posix_openpt(&H102) ' O_RDWR Or O_NOCTTY

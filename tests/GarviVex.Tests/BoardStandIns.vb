@@ -16,20 +16,12 @@ Public Class BoardStandIns
     End Sub
 
     Public Sub Start(Kind As String, ComPort As String, DeviceAlias As String, Optional DateCode As String = "20260101", Optional Extra As String = "")
-        Dim StandIn As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "stubs", "BoardStandIn", "bin", "Debug", "net48", "BoardStandIn.exe"))
+        Dim StandIn As String = IO.Path.Combine(RepositoryRoot, "stubs", "BoardStandIn", "bin", "Debug", "net48", "BoardStandIn.exe")
         Dim Info As New ProcessStartInfo("mono", $"""{StandIn}"" {Kind} {ComPort} {DeviceAlias} {DateCode} {Extra}") With {
             .WorkingDirectory = Folder, .UseShellExecute = False, .RedirectStandardOutput = True}
         Dim Lines As New List(Of String)
         Dim Board As Process = Process.Start(Info)
-        ' A thread of its own: Mono's asynchronous reads would hold a thread-pool thread per board.
-        Dim Reader As New Threading.Thread(Sub()
-                                               Dim Line As String = Board.StandardOutput.ReadLine()
-                                               While Line IsNot Nothing
-                                                   SyncLock Lines : Lines.Add(Line) : End SyncLock
-                                                   Line = Board.StandardOutput.ReadLine()
-                                               End While
-                                           End Sub) With {.IsBackground = True}
-        Reader.Start()
+        CollectLines(Board.StandardOutput, Lines)
         Boards(ComPort) = Board
         Output(ComPort) = Lines
         Assert.True(WaitFor(Function() Said(ComPort, " board on ")), "stand-in on " & ComPort & " did not start")

@@ -30,7 +30,7 @@ Public Class DiscoveryTests
         Using Boards As New BoardStandIns
             Boards.Start("if", "COM21", "Leaving")
             Boards.Start("comm", "COM22", "Staying")
-            SetPorts(PortLine("COM21", BoardHardwareId), PortLine("COM22", BoardHardwareId))
+            ListBoards("COM21", "COM22")
             Using Running As New RunningMainForm
                 Dim Main = Running.Main
                 Assert.Equal(2, UnitControls(Main).Count)
@@ -43,7 +43,7 @@ Public Class DiscoveryTests
                 Assert.IsType(Of GarviVex.MissionCommInterfaceSelectControl)(UnitControls(Main)(0))
 
                 Boards.Start("switch", "COM23", "Arriving")
-                SetPorts(PortLine("COM22", BoardHardwareId), PortLine("COM23", BoardHardwareId))
+                ListBoards("COM22", "COM23")
                 SendDeviceChange(Main)
                 Assert.True(WaitFor(Function() UnitControls(Main).Count = 2))
                 Assert.IsType(Of GarviVex.MiniWaveguideSwitchControl)(UnitControls(Main)(1))
@@ -57,7 +57,7 @@ Public Class DiscoveryTests
         Using Boards As New BoardStandIns
             Boards.Start("relay", "COM31", "One")
             Boards.Start("switch", "COM32", "Two")
-            SetPorts(PortLine("COM31", BoardHardwareId), PortLine("COM32", BoardHardwareId))
+            ListBoards("COM31", "COM32")
             Dim Main As New GarviVex.MainForm
             Main.Show()
             Assert.Equal(2, UnitControls(Main).Count)

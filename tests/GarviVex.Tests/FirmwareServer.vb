@@ -5,7 +5,6 @@
 Public Class FirmwareServer
     Implements IDisposable
 
-    Public Shared ReadOnly RepositoryRoot As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", ".."))
     Private ReadOnly Server As Process
     Private ReadOnly Log As New List(Of String)
 
@@ -14,14 +13,7 @@ Public Class FirmwareServer
         Dim Info As New ProcessStartInfo("python3", $"-m http.server {Address.Port} --bind {Address.Host} --directory ""{If(Folder, IO.Path.Combine(RepositoryRoot, "stubs", "firmware"))}""") With {
             .UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True}
         Server = Process.Start(Info)
-        Dim Reader As New Threading.Thread(Sub()
-                                               Dim Line As String = Server.StandardError.ReadLine()
-                                               While Line IsNot Nothing
-                                                   SyncLock Log : Log.Add(Line) : End SyncLock
-                                                   Line = Server.StandardError.ReadLine()
-                                               End While
-                                           End Sub) With {.IsBackground = True}
-        Reader.Start()
+        CollectLines(Server.StandardError, Log)
         Assert.True(WaitFor(Function()
                                 Try
                                     Using Client As New Net.Sockets.TcpClient(Address.Host, Address.Port)

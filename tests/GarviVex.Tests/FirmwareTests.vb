@@ -18,7 +18,7 @@ Public Class FirmwareTests
             Boards.Start("relay", "COM82", "Relay")
             Boards.Start("switch", "COM83", "Switch")
             Boards.Start("comm", "COM84", "Comm")
-            SetPorts(PortLine("COM81", BoardHardwareId), PortLine("COM82", BoardHardwareId), PortLine("COM83", BoardHardwareId), PortLine("COM84", BoardHardwareId))
+            ListBoards("COM81", "COM82", "COM83", "COM84")
             Using Running As New RunningMainForm
                 Dim Titles = {"1:If [COM81]", "2:Relay [COM82]", "3:Switch [COM83]", "4:Comm [COM84]"}.Select(Function(Text) Text & Available)
                 Assert.True(WaitFor(Function() UnitControls(Running.Main).Select(Function(Unit) Unit.Controls(0).Text).SequenceEqual(Titles), 15000))

@@ -34,7 +34,7 @@ Public Class PanelTests
                 Assert.Equal("Firmware: 20260101A744", Unit.FirmwareVersionToolStripMenuItem.Text)
             End Using
             ' Shown again, the panel starts from what the board now holds.
-            SetPorts(PortLine("COM51", BoardHardwareId))
+            ListBoards("COM51")
             Using Running As New RunningMainForm
                 Dim Unit = CType(Panel(Running), GarviVex.IFAdapterInterfaceControl)
                 Assert.True(WaitFor(Function() CStr(Unit.OutputSettingDomainUpDown.SelectedItem) = "+5.00" AndAlso Unit.FrequencySelectTrackbar.Value = 120))
@@ -48,7 +48,7 @@ Public Class PanelTests
             Boards.Start("if", "COM52", "Four")
             Boards.Start("if", "COM53", "Zero", Extra:="--subrevision=0")
             Boards.Start("attenuator", "COM54", "Attenuator")
-            SetPorts(PortLine("COM52", BoardHardwareId), PortLine("COM53", BoardHardwareId), PortLine("COM54", BoardHardwareId))
+            ListBoards("COM52", "COM53", "COM54")
             Using Running As New RunningMainForm
                 Dim Units = UnitControls(Running.Main).Cast(Of GarviVex.IFAdapterInterfaceControl)().ToList()
                 Assert.True(WaitFor(Function() Not Units(2).FrequencySelectGroupBox.Enabled))
@@ -154,7 +154,7 @@ Public Class PanelTests
         Using Boards As New BoardStandIns
             Boards.Start("relay", "COM59", "Healthy")
             Boards.Start("relay", "COM60", "Faulty", Extra:="--fault")
-            SetPorts(PortLine("COM59", BoardHardwareId), PortLine("COM60", BoardHardwareId))
+            ListBoards("COM59", "COM60")
             Using Running As New RunningMainForm
                 Dim Units = UnitControls(Running.Main).Cast(Of GarviVex.RelayController26)().ToList()
                 Assert.True(WaitFor(Function() Units(1).AdapterStatusColorsSplitContainer.Panel1.BackColor = Color.Red))

@@ -25,7 +25,7 @@ Public Module UserActions
     ''' <summary>Shows the board's panel in the main window and waits for its first update.</summary>
     Public Function ShowPanelFor(Boards As BoardStandIns, Kind As String, ComPort As String, DeviceAlias As String, Optional Extra As String = "", Optional DateCode As String = "20260101") As RunningMainForm
         Boards.Start(Kind, ComPort, DeviceAlias, DateCode, Extra)
-        SetPorts(PortLine(ComPort, BoardHardwareId))
+        ListBoards(ComPort)
         Dim Running As New RunningMainForm
         Assert.True(WaitFor(Function() Title(Running).StartsWith($"1:{DeviceAlias} [{ComPort}]"), 10000), "panel title: " & Title(Running))
         Return Running
