@@ -150,7 +150,7 @@ Public Class SelveniaAccessorySerialInterface
         Dim CheckSum As Integer
         ' The outgoing frame is STX, command, payload and ETX, followed by a checksum computed
         ' from that framed string.
-        CommandString = Chr(STX) + Chr(Command) + Data + Chr(ETX)
+        CommandString = Chr(STX) + ChrW(Command) + Data + Chr(ETX)
         CheckSum = GenerateCheckSumCommand(CommandString)
 
         Dim TotalCommand As String = CommandString + ChrW(CheckSum)
@@ -249,13 +249,12 @@ Public Class SelveniaAccessorySerialInterface
 
     Private Sub MessageAvailableTimer_Tick(sender As Object, e As EventArgs) Handles SerialDataProcessingTimer.Elapsed
 
-        ' Elapsed can fire again while a tick is still running. This flag makes the overlapping
-        ' call return at once.
-        Static InTimerTick As Boolean = False
-        If InTimerTick Then
+        ' Elapsed can fire again while a tick is still running. This flag, tested and set in one
+        ' step, makes the overlapping call return at once.
+        Static InTimerTick As Integer = 0
+        If Threading.Interlocked.Exchange(InTimerTick, 1) = 1 Then
             Exit Sub
         End If
-        InTimerTick = True
 
         If RunsOnMono AndAlso UnitSerialInterface.IsOpen Then
             Try
@@ -273,16 +272,16 @@ Public Class SelveniaAccessorySerialInterface
             RaiseEvent IxtetroStyleUnitMessageReceived(IxtetroStyleUnitSerialCommunicationMessageCommandByte, IxtetroStyleUnitSerialCommunicationMessageData, MessageBufferByteIndex)
             IxtetroStyleUnitSerialCommunicationStateMachine = sSerialStateMachine.Ack
         End If
-        InTimerTick = False
+        InTimerTick = 0
 
     End Sub
 
     ''' <summary>
-    ''' Runs on a SerialPort worker thread and copies whatever is available into the ring, starting
-    ''' at the write index.
+    ''' Runs on a SerialPort worker thread and copies what is available into the ring, starting at
+    ''' the write index. It takes no more than the ring's free space; the rest waits in the port.
     ''' </summary>
     Private Sub CommunicationInterface_DataReceived(sender As Object, e As IO.Ports.SerialDataReceivedEventArgs) Handles UnitSerialInterface.DataReceived
-        Dim SerialBytesToReadCount As Integer = UnitSerialInterface.BytesToRead
+        Dim SerialBytesToReadCount As Integer = Math.Min(UnitSerialInterface.BytesToRead, CInt((IxtetroStyleUnitSerialCommunicationBufferCurrentByteIndex + BUFFER_LENGTH - 1 - IxtetroStyleUnitSerialCommunicationBufferDataEndIndex) Mod BUFFER_LENGTH))
         Dim TempBuffer(SerialBytesToReadCount - 1) As Byte
         Dim RxBufferIdx As UInt32
 
@@ -290,14 +289,15 @@ Public Class SelveniaAccessorySerialInterface
             Exit Sub
         End If
 
-        UnitSerialInterface.Read(TempBuffer, 0, SerialBytesToReadCount)
+        ' Read can return fewer bytes than asked for, and only those are copied.
+        SerialBytesToReadCount = UnitSerialInterface.Read(TempBuffer, 0, SerialBytesToReadCount)
 
-        For RxBufferIdx = 0 To TempBuffer.Length - 1
+        For RxBufferIdx = 0 To SerialBytesToReadCount - 1
             IxtetroStyleUnitSerialCommunicationIncomingByteBuffer((RxBufferIdx + IxtetroStyleUnitSerialCommunicationBufferDataEndIndex) Mod BUFFER_LENGTH) = TempBuffer(RxBufferIdx)
 
         Next
 
         ' Moved only after the copy, so the parser sees only bytes already written.
-        IxtetroStyleUnitSerialCommunicationBufferDataEndIndex = (IxtetroStyleUnitSerialCommunicationBufferDataEndIndex + TempBuffer.Length) Mod BUFFER_LENGTH
+        IxtetroStyleUnitSerialCommunicationBufferDataEndIndex = (IxtetroStyleUnitSerialCommunicationBufferDataEndIndex + SerialBytesToReadCount) Mod BUFFER_LENGTH
     End Sub
 End Class

@@ -464,7 +464,7 @@ Module VariousGlobalFunctionsAndSuch
         For i As Integer = 0 To Length - 1
             RawDataAsHexAscii.Append(rawBytes(i).ToString("X2", ci))
         Next
-        SendPacket = Chr(STX) & Chr(Command) & RawDataAsHexAscii.ToString & Chr(ETX)
+        SendPacket = Chr(STX) & ChrW(Command) & RawDataAsHexAscii.ToString & Chr(ETX)
         CheckSum = VariousGlobalFunctionsAndSuch.GenerateCheckSumCommand(SendPacket)
         If CheckSum = &H17 Then RetVal = True
         Return RetVal

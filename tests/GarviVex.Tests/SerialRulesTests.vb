@@ -26,6 +26,8 @@ Public Class SerialRulesTests
             Assert.Equal(Framed(2, &H36, "008C8647").ToArray(), Pty.ReadBytes(12))
             Link.SendBinaryCommand(&H30, Nothing, 0)
             Assert.Equal(New Byte() {2, &H30, 3, 2 Xor &H30 Xor 3}, Pty.ReadBytes(4))
+            Link.SendBinaryCommand(&H80, Nothing, 0)
+            Assert.Equal(New Byte() {2, &H80, 3, 2 Xor &H80 Xor 3}, Pty.ReadBytes(4))
             Link.Close()
         End Using
     End Sub
@@ -45,6 +47,20 @@ Public Class SerialRulesTests
             Assert.True(WaitFor(Function() Received.Count > 0))
             Threading.Thread.Sleep(100)
             Assert.Equal({"31:0B"}, Received)
+            Link.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ABurstLongerThanTheReceiveRingArrivesWhole()
+        Using Pty As New TestPty("COM75")
+            Dim Link As New GarviVex.SelveniaAccessorySerialInterface
+            AddHandler Link.IxtetroStyleUnitMessageReceived, AddressOf OnMessage
+            Link.Connect("COM75")
+            Dim Payloads = Enumerable.Range(0, 300).Select(Function(Index) Index.ToString("X4") & New String("0"c, 26)).ToList()
+            Pty.WriteBytes(Payloads.SelectMany(Function(Payload) Framed(6, &H31, Payload)).ToArray())
+            Assert.True(WaitFor(Function() Received.Count >= Payloads.Count, 20000), Received.Count & " of " & Payloads.Count)
+            Assert.Equal(Payloads.Select(Function(Payload) "31:" & Payload), Received)
             Link.Close()
         End Using
     End Sub
