@@ -240,10 +240,10 @@ Public Class IfAdapterInterfaceClass
             'If ForcedClose set the FlagToCompareWith variable to exit loop
             If ForcedClose Then
                 FlagToCompareWith = True
-                ForcedClose = False
             End If
         End While
-        MessageRetryTimer.Enabled = False
+        ' CloseComm drops the retry timer when it ends the wait.
+        If Not IsNothing(MessageRetryTimer) Then MessageRetryTimer.Enabled = False
         MessageRetryTimer = Nothing
     End Sub
 
@@ -256,8 +256,8 @@ Public Class IfAdapterInterfaceClass
 
         If FirmwareUpdateInProgress Then Exit Sub 'If local variable FirmwareUpdateInProgress is set true, return program
         ' This is set before any command is sent. That stops the status timer from polling, and a
-        ' re-entrant call through DoEvents returns at once. It is cleared only after
-        ' ExitBootloader.
+        ' re-entrant call through DoEvents returns at once. It is cleared after ExitBootloader,
+        ' or when the download fails.
         FirmwareUpdateInProgress = True 'Set variable true to indicate that we're in the middle of a firmware update so we dont try re-entrant updates.
 
         Dim ProgressValue As Integer = 0
@@ -266,7 +266,14 @@ Public Class IfAdapterInterfaceClass
         RaiseEvent FirmwareUpdateEventStatus("Serial Download: Preparing File...", ProgressValue) 'Alert the client class of a bootloader session starting, and send a reset value of 0 to ProgressBar
         Dim FirmwareBinaryBuffer() As Byte = {}
         ReDim FirmwareBinaryBuffer(FlashSize - 1)
-        Call GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, FirmwareBinaryBuffer, ProcessFlashStartAddressOffset) 'Parse a complete target flash binary reference file previously compiled
+        Try
+            Call GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, FirmwareBinaryBuffer, ProcessFlashStartAddressOffset) 'Parse a complete target flash binary reference file previously compiled
+        Catch
+            ' A failed download ends the update here. The board stays in its bootloader, and
+            ' polling and a later update can go on.
+            FirmwareUpdateInProgress = False
+            Exit Sub
+        End Try
 
         ' Sectors must be prepared and acknowledged before the first page is written, and this
         ' call blocks until then.
@@ -281,7 +288,8 @@ Public Class IfAdapterInterfaceClass
         ' Programming runs from 0x08009800 (flash start plus NewApplicationCodeAddress) up to
         ' 0x08020000, so nothing below the application start is written. Each pass sends at most
         ' 64 bytes, and the buffer index is the address minus 0x08000000.
-        While (ProgramAddress < EndAddress)
+        ' A close of the port (ForcedClose) ends programming.
+        While (ProgramAddress < EndAddress) And Not ForcedClose
 
             FlashPacket.Address = ProgramAddress
 
@@ -320,8 +328,8 @@ Public Class IfAdapterInterfaceClass
             Application.DoEvents()
         End While
 
-        ' Sent once, without waiting for an acknowledgement.
-        ExitBootloader()
+        ' Sent once, without waiting for an acknowledgement, unless the port was closed.
+        If Not ForcedClose Then ExitBootloader()
 
         FirmwareUpdateInProgress = False
 
@@ -488,7 +496,7 @@ Public Class IfAdapterInterfaceClass
 
     Public Function IsConnected() As Boolean
 
-        Return VcpInterface.IsConnected()
+        Return VcpInterface IsNot Nothing AndAlso VcpInterface.IsConnected()
 
     End Function
 
@@ -541,7 +549,7 @@ Public Class IfAdapterInterfaceClass
         End If
 
         ''If the serial unit is still connected then close it
-        If VcpInterface.IsConnected Then
+        If VcpInterface IsNot Nothing AndAlso VcpInterface.IsConnected Then
             Try
                 VcpInterface.Close()
             Catch ex As Exception
@@ -550,7 +558,7 @@ Public Class IfAdapterInterfaceClass
         End If
 
         '' Do a complete reinit of adapter and dispose of serial interface
-        PollStatusTimer.Enabled = False
+        If Not IsNothing(PollStatusTimer) Then PollStatusTimer.Enabled = False
         PollStatusTimer = Nothing
         MessageRetryTimer = Nothing
         VcpInterface = Nothing

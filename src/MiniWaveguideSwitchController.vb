@@ -335,8 +335,7 @@ Public Class MiniWaveguideSwitchController
     ''' pass, and again only when RetrySerialCommunicationAction is set back to True.
     ''' </summary>
     Private Sub SendBinaryCommandWithRetry(ByVal Command As Byte, ByRef Data As Object, ByVal Size As UInt32, ByRef FlagToCompareWith As Boolean)
-        ' After CloseComm this stays True until the next Connect or until a waiting loop consumes
-        ' it, so nothing is sent in between.
+        ' After CloseComm this stays True until the next Connect, so nothing is sent in between.
         If ForcedClose = True Then
             Exit Sub
         End If
@@ -353,15 +352,14 @@ Public Class MiniWaveguideSwitchController
 
             Application.DoEvents()
 
-            ' CloseComm sets ForcedClose. Setting the flag ends the wait, and clearing ForcedClose
-            ' lets later commands run.
+            ' CloseComm sets ForcedClose. Setting the flag ends the wait, and ForcedClose stays set.
             If ForcedClose = True Then
                 FlagToCompareWith = True
-                ForcedClose = False
             End If
         End While
-        ' The timer is dropped here, so the next call builds a new one.
-        MessageRetryTimer.Enabled = False
+        ' The timer is dropped here, so the next call builds a new one. CloseComm has already
+        ' dropped it when it ended the wait.
+        If IsNothing(MessageRetryTimer) = False Then MessageRetryTimer.Enabled = False
         MessageRetryTimer = Nothing
     End Sub
 
@@ -388,7 +386,14 @@ Public Class MiniWaveguideSwitchController
         FirmwareUpdateInProgress = True
         RaiseEvent FirmwareUpdateEventStatus("Serial Download: Preparing File...", ProgressPercentage)
         ReDim BinaryImage(FlashSize - 1)
-        GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, BinaryImage, ProcessFlashStartAddressOffset)
+        Try
+            GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, BinaryImage, ProcessFlashStartAddressOffset)
+        Catch
+            ' A failed download ends the update here. The board stays in its bootloader, and
+            ' polling and a later update can go on.
+            FirmwareUpdateInProgress = False
+            Exit Sub
+        End Try
 
         'Send a command to the bootloader to prepare to have the program written to flash
         BootloaderPrepareFlashSectors()
@@ -402,7 +407,8 @@ Public Class MiniWaveguideSwitchController
         AddressIndex = ProcessFlashStartAddressOffset + NewApplicationCodeAddress
         EndOfFirmware = ProcessFlashStartAddressOffset + FlashSize
 
-        While AddressIndex < EndOfFirmware
+        ' A close of the port (ForcedClose) ends writing.
+        While AddressIndex < EndOfFirmware And ForcedClose = False
 
             BootloaderController.Address = AddressIndex
 
@@ -448,8 +454,8 @@ Public Class MiniWaveguideSwitchController
         End While
 
         'Exit the bootloader and reset application code
-        ExitBootloader()
-        ' The exit command is sent once, with no wait for its reply.
+        If ForcedClose = False Then ExitBootloader()
+        ' The exit command is sent once, with no wait for its reply, and not after a close.
         FirmwareUpdateInProgress = False
 
     End Sub
@@ -612,7 +618,7 @@ Public Class MiniWaveguideSwitchController
     End Function
 
     Public Function IsConnected() As Boolean
-        Return (VcpInterface.IsConnected)
+        Return (VcpInterface IsNot Nothing AndAlso VcpInterface.IsConnected)
     End Function
 
     Public Function Connect(ByVal ComPort As String) As Boolean
@@ -711,7 +717,7 @@ Public Class MiniWaveguideSwitchController
             End If
         End If
 
-        If (VcpInterface.IsConnected) Then
+        If (VcpInterface IsNot Nothing AndAlso VcpInterface.IsConnected) Then
             Try
                 VcpInterface.Close()
             Catch ex As Exception
@@ -720,7 +726,7 @@ Public Class MiniWaveguideSwitchController
         End If
 
         ' The timer is disabled first, because setting it to Nothing does not stop it from firing.
-        PollStatusTimer.Enabled = False
+        If IsNothing(PollStatusTimer) = False Then PollStatusTimer.Enabled = False
         PollStatusTimer = Nothing
         MessageRetryTimer = Nothing
         VcpInterface = Nothing

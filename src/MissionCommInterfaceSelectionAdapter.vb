@@ -317,11 +317,10 @@ Public Class MissionCommInterfaceSelectionAdapter
             Application.DoEvents()
             If ForcedClose Then
                 FlagToCompareWith = True
-                ForcedClose = False
             End If
         Loop
         'Disable the retry timer
-        MessageRetryTimer.Enabled = False
+        If MessageRetryTimer IsNot Nothing Then MessageRetryTimer.Enabled = False
 
         'Clear the timer
         MessageRetryTimer = Nothing
@@ -344,7 +343,14 @@ Public Class MissionCommInterfaceSelectionAdapter
 
         Dim gg As UInt32
         gg = ProcessFlashStartAddressOffset
-        VariousGlobalFunctionsAndSuch.GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, HexFileContents, gg)
+        Try
+            VariousGlobalFunctionsAndSuch.GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, HexFileContents, gg)
+        Catch
+            ' A failed download ends the update here. The board stays in its bootloader, and
+            ' polling and a later update can go on.
+            FirmwareUpdateInProgress = False
+            Exit Sub
+        End Try
         'Prepare the flash sectors
         BootloaderPrepareFlashSectors()
 
@@ -355,7 +361,8 @@ Public Class MissionCommInterfaceSelectionAdapter
         Dim AddressToWriteFrom As UInt32 = ProcessFlashStartAddressOffset + NewApplicationCodeAddress
         Dim EndOfAddressRange As UInt32 = ProcessFlashStartAddressOffset + FlashSize
 
-        Do Until AddressToWriteFrom >= EndOfAddressRange
+        ' A close of the port (ForcedClose) ends programming.
+        Do Until AddressToWriteFrom >= EndOfAddressRange Or ForcedClose
 
             'Copy the first 64 bytes (maybe less) from HexFileContents into the CurrentWriteFlashPacket
             CurrentWriteFlashPacket.Address = AddressToWriteFrom
@@ -398,7 +405,7 @@ Public Class MissionCommInterfaceSelectionAdapter
         Loop
 
         'End the firmware update
-        ExitBootloader()
+        If Not ForcedClose Then ExitBootloader()
         FirmwareUpdateInProgress = False
     End Sub
 
@@ -515,7 +522,7 @@ Public Class MissionCommInterfaceSelectionAdapter
     End Function
 
     Public Function IsConnected() As Boolean
-        Return VcpInterface.IsConnected()
+        Return VcpInterface IsNot Nothing AndAlso VcpInterface.IsConnected()
     End Function
 
     Public Function Connect(ComPort As String) As Boolean

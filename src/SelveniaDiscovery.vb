@@ -80,7 +80,7 @@ Public Class SelveniaDiscovery
 
     ''' <summary>
     ''' Returns "" if no reply arrives in time, and Nothing if the reply had no alias block. Once
-    ''' the alias is not Nothing it is cached, and later calls send nothing.
+    ''' the alias is not Nothing it is cached, and later calls send nothing until the next Connect.
     ''' </summary>
     Public Function GetAlias() As String
         Dim devAlias As String = ""
@@ -129,7 +129,7 @@ Public Class SelveniaDiscovery
     End Function
 
     Public Function IsConnected() As Boolean
-        Return VcpInterface.IsConnected
+        Return VcpInterface IsNot Nothing AndAlso VcpInterface.IsConnected
     End Function
 
     ''' <summary>
@@ -150,6 +150,7 @@ Public Class SelveniaDiscovery
             ProjectInfoReceived = False
             InitializeStructureWithValue(ProjectInfo, 0, Marshal.SizeOf(GetType(sProjectInfo)))
             AdapterType = -1
+            DeviceAlias = Nothing
         Catch ex As Exception
             VcpInterface = Nothing
         End Try
@@ -158,7 +159,7 @@ Public Class SelveniaDiscovery
     End Function
 
     Public Sub CloseComm()
-        If VcpInterface.IsConnected Then
+        If VcpInterface IsNot Nothing AndAlso VcpInterface.IsConnected Then
             Try
                 VcpInterface.Close()
             Catch ex As Exception

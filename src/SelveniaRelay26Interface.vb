@@ -253,16 +253,15 @@ Public Class SelveniaRelay26Interface
                 VcpInterface.SendBinaryCommand(Command, Data, Size)
             End If
             Application.DoEvents()
-            ' A close ends the wait as if it succeeded. Clearing ForcedClose means the close
-            ' aborts only this one wait.
+            ' A close ends the wait as if it succeeded. ForcedClose stays set, so no later
+            ' command is sent.
             If ForcedClose Then
                 FlagToCompareWith = True
-                ForcedClose = False
             End If
         End While
         ' The retry timer is discarded after each call, so every command starts with a fresh 1500
-        ' ms timer.
-        MessageRetryTimer.Enabled = False
+        ' ms timer. A close has already discarded it.
+        If Not IsNothing(MessageRetryTimer) Then MessageRetryTimer.Enabled = False
         MessageRetryTimer = Nothing
     End Sub
 
@@ -302,7 +301,14 @@ Public Class SelveniaRelay26Interface
         RaiseEvent FirmwareUpdateEventStatus("Serial Download: Preparing File...", UpdateProgress)
         ' The buffer spans all 128 KB of flash. It is indexed by device address minus &H8000000.
         Dim NewFirmware(FlashSize - 1) As Byte
-        GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, NewFirmware, ProcessFlashStartAddressOffset) 'First parse the file into usable firmware
+        Try
+            GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, NewFirmware, ProcessFlashStartAddressOffset) 'First parse the file into usable firmware
+        Catch
+            ' A failed download ends the update here. The board stays in its bootloader, and
+            ' polling and a later update can go on.
+            FirmwareUpdateInProgress = False
+            Exit Sub
+        End Try
         BootloaderPrepareFlashSectors()
 
 
@@ -313,7 +319,8 @@ Public Class SelveniaRelay26Interface
         ' Programming covers &H8009800 up to &H801FFFF. Bytes of the image below
         ' NewApplicationCodeAddress are never sent.
         BaseAddress = ProcessFlashStartAddressOffset + NewApplicationCodeAddress
-        Do While BaseAddress < ProcessFlashStartAddressOffset + FlashSize  'Loop until you reach the end of the new firmware file
+        ' A close of the port (ForcedClose) ends programming.
+        Do While BaseAddress < ProcessFlashStartAddressOffset + FlashSize And Not ForcedClose 'Loop until you reach the end of the new firmware file
             BlockHeader.Address = BaseAddress
             ' With 64-byte blocks starting at &H9800, the final block ends exactly at the end of
             ' flash. Clamping keeps the copy inside NewFirmware if the block size has been halved.
@@ -350,9 +357,9 @@ Public Class SelveniaRelay26Interface
             Application.DoEvents()
 
         Loop
-        ' The exit command is sent once with no retry. The in-progress flag is cleared after it,
-        ' which lets status polling resume.
-        ExitBootloader()
+        ' The exit command is sent once with no retry, and not after a close. The in-progress flag
+        ' is cleared after it, which lets status polling resume.
+        If Not ForcedClose Then ExitBootloader()
         FirmwareUpdateInProgress = False
     End Sub
 #End Region
@@ -588,7 +595,7 @@ Public Class SelveniaRelay26Interface
     End Function
 
     Public Function IsConnected() As Boolean
-        IsConnected = VcpInterface.IsConnected()
+        IsConnected = VcpInterface IsNot Nothing AndAlso VcpInterface.IsConnected()
     End Function
 
     Public Sub CloseComm()
@@ -597,14 +604,14 @@ Public Class SelveniaRelay26Interface
                 FirmwareUpdateCheckBackgroundWorker.CancelAsync()
             End If
         End If
-        If VcpInterface.IsConnected Then
+        If VcpInterface IsNot Nothing AndAlso VcpInterface.IsConnected Then
             Try
                 VcpInterface.Close()
             Catch ex As Exception
 
             End Try
         End If
-        PollStatusTimer.Enabled = False
+        If Not IsNothing(PollStatusTimer) Then PollStatusTimer.Enabled = False
         PollStatusTimer = Nothing
         MessageRetryTimer = Nothing
         VcpInterface = Nothing

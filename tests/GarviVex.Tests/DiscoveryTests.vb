@@ -53,6 +53,32 @@ Public Class DiscoveryTests
     End Sub
 
     <Fact>
+    Public Sub APanelWhosePortWillNotOpenIsShownDisconnectedAndDismissedQuietly()
+        For Each Unit As Control In {New GarviVex.IFAdapterInterfaceControl(0, "COM29"), New GarviVex.RelayController26(0, "COM29"),
+                                                  New GarviVex.MiniWaveguideSwitchControl(0, "COM29"), New GarviVex.MissionCommInterfaceSelectControl(0, "COM29")}
+            Assert.Equal("1: [Disconnected]", Unit.Controls(0).Text)
+            Assert.False(CObj(Unit).IsConnected())
+            CObj(Unit).PrepareForDismissal()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TheScannerAsksEachNewlyConnectedBoardForItsAlias()
+        Using Boards As New BoardStandIns
+            Boards.Start("relay", "COM24", "First")
+            Boards.Start("switch", "COM25", "Second")
+            Dim Scanner As New GarviVex.SelveniaDiscovery
+            For Each Board In {("COM24", "First"), ("COM25", "Second")}
+                Assert.True(Scanner.Connect(Board.Item1))
+                Assert.Equal(Board.Item2, Scanner.GetAlias())
+                Scanner.CloseComm()
+            Next
+            Assert.False(Scanner.IsConnected())
+            Scanner.CloseComm()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ClosingTheWindowClosesEveryPort()
         Using Boards As New BoardStandIns
             Boards.Start("relay", "COM31", "One")

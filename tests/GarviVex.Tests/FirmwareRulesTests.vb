@@ -33,6 +33,43 @@ Public Class FirmwareRulesTests
     End Sub
 
     <Theory>
+    <InlineData("IfAdapterInterfaceClass", "A764")>
+    <InlineData("SelveniaRelay26Interface", "A640")>
+    <InlineData("MiniWaveguideSwitchController", "A641")>
+    <InlineData("MissionCommInterfaceSelectionAdapter", "A642")>
+    Public Sub AFailedDownloadCanBeTriedAgainAndClosingThePortEndsTheUpdate(AdapterClass As String, ProjectInfo As String)
+        Using Pty As New TestPty("COM74")
+            Dim Adapter As Object = Activator.CreateInstance(GetType(GarviVex.MainForm).Assembly.GetType("GarviVex." & AdapterClass))
+            Adapter.Connect("COM74")
+            Dim Commands As New List(Of Byte)
+            Dim Board As New Windows.Forms.Timer With {.Interval = 20}
+            ' A board in its bootloader that answers its config, and is unplugged when asked to
+            ' prepare its sectors.
+            AddHandler Board.Tick, Sub()
+                                       Dim Bytes = Pty.ReadBytes(4096, 1)
+                                       For Each Start In Enumerable.Range(0, Bytes.Length).Where(Function(Index) Bytes(Index) = 2 AndAlso Index + 1 < Bytes.Length)
+                                           Commands.Add(Bytes(Start + 1))
+                                           If Bytes(Start + 1) = &H30 Then Pty.WriteBytes(SerialRulesTests.Framed(6, &H30, ProjectInfo).ToArray())
+                                           If Bytes(Start + 1) = &H25 Then Adapter.CloseComm()
+                                       Next
+                                   End Sub
+            Board.Start()
+            Assert.True(WaitFor(Function() CInt(Adapter.Config.ProjectId.Flags) >= &H40))
+            ' With no firmware server the download fails and nothing reaches the board; with it the
+            ' update starts again.
+            Adapter.CheckForFirmwareUpdate()
+            Assert.DoesNotContain(CByte(&H25), Commands)
+            Using Server As New FirmwareServer
+                Adapter.CheckForFirmwareUpdate()
+            End Using
+            Board.Stop()
+            Assert.Contains(CByte(&H25), Commands)
+            Assert.DoesNotContain(CByte(&H21), Commands)
+            Assert.False(Adapter.IsConnected())
+        End Using
+    End Sub
+
+    <Theory>
     <InlineData("20260601A744", "20260101A744", True)>
     <InlineData("20260101A744", "20260101A744", False)>
     <InlineData("20251231A744", "20260101A744", False)>
