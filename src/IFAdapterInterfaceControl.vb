@@ -115,8 +115,8 @@ Public Class IFAdapterInterfaceControl
     End Function
 
     ''' <summary>
-    ''' After this call AdapterInterface is Nothing, and only GetFirmwareVersionDisplayString checks
-    ''' for that.
+    ''' After this call AdapterInterface is Nothing. The handlers of the user's actions check for
+    ''' that and do nothing, and ControlIsInitialized keeps the trackbar and output from sending.
     ''' </summary>
     Public Sub PrepareForDismissal()
         AdapterInterface.CloseComm()
@@ -126,6 +126,7 @@ Public Class IFAdapterInterfaceControl
         ' Setting a WithEvents field to Nothing also detaches its Handles subscriptions.
         UpdateLabelsAndControlsTimer = Nothing
         AdapterInterface = Nothing
+        ControlIsInitialized = False
 
         DeviceMonitorAndControlGroupBox.Text = $"{MyId + 1}: [Disconnected]"
         AdapterStatusColorsSplitContainer.Panel1.ForeColor = Color.FromKnownColor(KnownColor.ControlDarkDark)
@@ -190,8 +191,8 @@ Public Class IFAdapterInterfaceControl
             If Not IsAttenuatorAdapter Then
                 ' IFFrequency is in Hz and the trackbar counts in 10 MHz steps. For example,
                 ' 1,500,000,000 / 10,000,000 = 150. The TrackBar throws for values outside 90 to
-                ' 210 (0.90 to 2.10 GHz).
-                FrequencySelectTrackbar.Value = CInt(StatusUpdate.IFFrequency / 10000000)
+                ' 210 (0.90 to 2.10 GHz), so those are held at the nearer end.
+                FrequencySelectTrackbar.Value = Math.Max(FrequencySelectTrackbar.Minimum, Math.Min(FrequencySelectTrackbar.Maximum, CInt(StatusUpdate.IFFrequency / 10000000)))
                 FrequencySelectGroupBox.Text = $"Frequency: {AdapterInterface.Config.Status.IFFrequency / 1000000000:0.00}GHz"
             Else
                 If FrequencySelectGroupBox.Enabled Then
@@ -202,8 +203,8 @@ Public Class IFAdapterInterfaceControl
             ' Item i means 8 − 0.25·i. For example, StepAttenuation 300 / 25 = 12 selects "+5.00",
             ' which matches the 8 − 5 = 3 sent by the output handler.
             Dim CurrentStepAttenuationSelectionWithin25StepRange As Integer = CInt(StatusUpdate.StepAttenuation / 25)
-            ' There are 128 entries, and indexes above that count fall back to index 0.
-            If CurrentStepAttenuationSelectionWithin25StepRange > OutputSettingDomainUpDown.Items.Count Then
+            ' There are 128 entries, and indexes from that count up fall back to index 0.
+            If CurrentStepAttenuationSelectionWithin25StepRange >= OutputSettingDomainUpDown.Items.Count Then
                 CurrentStepAttenuationSelectionWithin25StepRange = 0
             End If
 
@@ -271,10 +272,12 @@ Public Class IFAdapterInterfaceControl
     End Sub
 
     Private Sub AdapterStatusColorsSplitContainer_Panel1_DoubleClick(sender As Object, e As EventArgs) Handles AdapterStatusColorsSplitContainer.Panel1.DoubleClick
+        If IsNothing(AdapterInterface) Then Exit Sub
         AdapterInterface.Identify()
     End Sub
 
     Private Sub IfStatusSplitContainer_Panel1_DoubleClick(sender As Object, e As EventArgs) Handles IfStatusSplitContainer.Panel1.DoubleClick
+        If IsNothing(AdapterInterface) Then Exit Sub
         ' The toggle uses the last polled Flags, so it reflects the state at the most recent
         ' status.
         If (AdapterInterface.Config.Status.Flags And &H1) > 0 Then
@@ -285,6 +288,7 @@ Public Class IFAdapterInterfaceControl
     End Sub
 
     Private Sub ReferenceTypeSplitContainer_Panel1_DoubleClick(sender As Object, e As EventArgs) Handles ReferenceTypeSplitContainer.Panel1.DoubleClick
+        If IsNothing(AdapterInterface) Then Exit Sub
         If (AdapterInterface.Config.Status.Flags And &H2) > 0 Then
             AdapterInterface.TenMHzDisable()
         Else
@@ -293,6 +297,7 @@ Public Class IFAdapterInterfaceControl
     End Sub
 
     Private Sub ReferenceTypeSplitContainer_Panel2_DoubleClick(sender As Object, e As EventArgs) Handles ReferenceTypeSplitContainer.Panel2.DoubleClick
+        If IsNothing(AdapterInterface) Then Exit Sub
 
         If (AdapterInterface.Config.Status.Flags And &H8) > 0 Then
             AdapterInterface.FiftyMHzDisable()
@@ -314,6 +319,7 @@ Public Class IFAdapterInterfaceControl
     End Sub
 
     Private Sub SetAliasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SetAliasToolStripMenuItem.Click
+        If IsNothing(AdapterInterface) Then Exit Sub
         Dim CurrentlySetAlais As String = VariousGlobalFunctionsAndSuch.BytestoSanitizedString(AdapterInterface.Config.DeviceAlias)
 
         Dim CurrentDeviceNewAliasFromDialogueBox As String = InputBox("Set Unit Alias", "Unit Alias", CurrentlySetAlais, -1, -1)
@@ -380,6 +386,7 @@ Public Class IFAdapterInterfaceControl
     ''' restarted here.
     ''' </summary>
     Private Sub UpdateFirmwareToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles UpdateFirmwareToolStripMenuItem.Click
+        If IsNothing(AdapterInterface) Then Exit Sub
         UpdateLabelsAndControlsTimer.Enabled = False
         ' When already in the bootloader, the update check runs and the owner is notified.
         ' Otherwise the adapter is only switched into the bootloader.
@@ -393,6 +400,7 @@ Public Class IFAdapterInterfaceControl
     End Sub
 
     Private Sub IfStatusSplitContainerPanel1MouseHoverHandler(sender As Object, e As EventArgs) Handles IfStatusSplitContainer.Panel1.MouseHover
+        If IsNothing(AdapterInterface) Then Exit Sub
         Dim TargetPanel As SplitterPanel = CType(sender, SplitterPanel)
 
         If (AdapterInterface.Config.Status.Flags And &H1) > 0 Then
@@ -404,6 +412,7 @@ Public Class IFAdapterInterfaceControl
         End If
     End Sub
     Private Sub ReferenceTypeSplitContainerPanel1MouseHoverHandler(sender As Object, e As EventArgs) Handles ReferenceTypeSplitContainer.Panel1.MouseHover
+        If IsNothing(AdapterInterface) Then Exit Sub
         Dim TargetPanel As SplitterPanel = CType(sender, SplitterPanel)
 
         ' This tests the same bit as &H2.
@@ -417,6 +426,7 @@ Public Class IFAdapterInterfaceControl
     End Sub
 
     Private Sub ReferenceTypeSplitContainerPanel2MouseHoverHandler(sender As Object, e As EventArgs) Handles ReferenceTypeSplitContainer.Panel2.MouseHover
+        If IsNothing(AdapterInterface) Then Exit Sub
         Dim TargetPanel As SplitterPanel = CType(sender, SplitterPanel)
 
         ' This tests the same bit as &H8.

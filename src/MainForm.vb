@@ -170,13 +170,16 @@ Public Class MainForm
         Next
 
         If SelveniaCircuitPortNotes.Count > 0 Then
-            ' New units are numbered from the count of controls already held in all four arrays.
-            ' That number becomes both the constructor Id and the panel name "UnitPanel" & number,
-            ' which pruning looks up later.
+            ' New units are numbered from the count of controls already held in all four arrays,
+            ' skipping any number a unit on the form still holds. That number becomes both the
+            ' constructor Id and the panel name "UnitPanel" & number, which pruning looks up later.
             Dim UnitNumber As Byte = ControlCounter
             Dim I As Integer
             Dim AdapterCounter As Integer
             For I = 0 To SelveniaCircuitPortNotes.Count - 1
+                While MainControlPanel.Controls.ContainsKey("UnitPanel" & UnitNumber)
+                    UnitNumber += 1
+                End While
                 ProjectId = SelveniaCircuitPortNotes(I).ProjectId
                 AdapterType = SelveniaCircuitPortNotes(I).AdapterType
 
@@ -453,6 +456,7 @@ Public Class MainForm
 
                     End If
                     MainControlPanel.Controls.Remove(ControlToRemove)
+                    ControlToRemove.Dispose()
 
                     Me.ResumeLayout()
                 Else
@@ -487,6 +491,7 @@ Public Class MainForm
 
                     End If
                     MainControlPanel.Controls.Remove(ControlToRemove)
+                    ControlToRemove.Dispose()
                     Me.ResumeLayout()
                 Else
                 End If
@@ -522,6 +527,7 @@ Public Class MainForm
 
                     End If
                     MainControlPanel.Controls.Remove(ControlToRemove)
+                    ControlToRemove.Dispose()
                     Me.ResumeLayout()
 
 
@@ -558,6 +564,7 @@ Public Class MainForm
 
                     End If
                     MainControlPanel.Controls.Remove(ControlToRemove)
+                    ControlToRemove.Dispose()
                     Me.ResumeLayout()
 
                 End If

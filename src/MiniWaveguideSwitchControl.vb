@@ -52,7 +52,7 @@ Public Class MiniWaveguideSwitchControl
         MyId = Index
 
         WaveguideSwitchPositionSplitContainer.Panel1.ForeColor = WaveguideSwitchPositionSplitContainer.Panel1.BackColor
-        WaveguideSwitchPositionSplitContainer.Panel2.ForeColor = WaveguideSwitchPositionSplitContainer.Panel1.BackColor
+        WaveguideSwitchPositionSplitContainer.Panel2.ForeColor = WaveguideSwitchPositionSplitContainer.Panel2.BackColor
 
         ' With no port name, nothing connects and the designer title and dark status colour stay.
         ' The timer still starts, but ticks return early until a status or config update arrives.
@@ -97,7 +97,7 @@ Public Class MiniWaveguideSwitchControl
     ''' <summary>
     ''' The comm port is closed before the reference is dropped. Setting the WithEvents fields to
     ''' Nothing detaches their Handles handlers, so no further ticks or adapter events reach this
-    ''' control.
+    ''' control. The handlers of the user's actions then do nothing.
     ''' </summary>
     Public Sub PrepareForDismissal()
 
@@ -112,6 +112,7 @@ Public Class MiniWaveguideSwitchControl
 
         ' clean up device i.e. stop firmware update delegate
         AdapterInterface = Nothing
+        ControlIsInitialized = False
 
         ' Reset Device ID and connection indicator
         DeviceMonitorAndControlGroupBox.Text = String.Format("{0}: [Disconnected]", MyId + 1)
@@ -428,10 +429,12 @@ Public Class MiniWaveguideSwitchControl
     End Sub
 
     Private Sub AdapterStatusColorsSplitContainer_Panel1_DoubleClick(sender As Object, e As EventArgs) Handles AdapterStatusColorsSplitContainer.Panel1.DoubleClick
+        If IsNothing(AdapterInterface) Then Exit Sub
         AdapterInterface.Identify()
     End Sub
 
     Private Sub SetAliasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SetAliasToolStripMenuItem.Click
+        If IsNothing(AdapterInterface) Then Exit Sub
 
         Dim OldAliasString = BytestoSanitizedString(AdapterInterface.Config.DeviceAlias)
         Dim LocalAliasString As String
@@ -486,6 +489,7 @@ Public Class MiniWaveguideSwitchControl
     End Sub
 
     Private Sub UpdateFirmwareToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles UpdateFirmwareToolStripMenuItem.Click
+        If IsNothing(AdapterInterface) Then Exit Sub
 
         ' First, disable the update label since we want to keep the text constant through the update process
         UpdateLabelsAndControlsTimer.Enabled = False
@@ -511,6 +515,7 @@ Public Class MiniWaveguideSwitchControl
     End Sub
 
     Private Sub AdapterStatusColorsSplitContainerPanel1MouseHoverHandler(sender As Object, e As EventArgs) Handles AdapterStatusColorsSplitContainer.Panel1.MouseHover
+        If IsNothing(AdapterInterface) Then Exit Sub
 
         Dim Temp = CType(sender, SplitterPanel)
 
@@ -533,6 +538,7 @@ Public Class MiniWaveguideSwitchControl
     End Sub
 
     Private Sub Position1Button_Click(sender As Object, e As EventArgs) Handles Position1Button.Click, Position2Button.Click
+        If IsNothing(AdapterInterface) Then Exit Sub
 
         Dim LocalButton = CType(sender, Button)
 

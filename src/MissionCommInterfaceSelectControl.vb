@@ -71,8 +71,8 @@ Public Class MissionCommInterfaceSelectControl
 
     ''' <summary>
     ''' The comm link is closed before the references are dropped. Setting the WithEvents fields to
-    ''' Nothing detaches their Handles handlers. Afterwards, members that use AdapterInterface must
-    ''' not be called.
+    ''' Nothing detaches their Handles handlers. Afterwards IsConnected must not be called, and the
+    ''' handlers of the user's actions do nothing.
     ''' </summary>
     Public Sub PrepareForDismissal()
         AdapterInterface.CloseComm()
@@ -203,10 +203,12 @@ Public Class MissionCommInterfaceSelectControl
     End Sub
 
     Private Sub AdapterStatusColorsSplitContainer_Panel1_DoubleClick(sender As Object, e As EventArgs) Handles AdapterStatusColorsSplitContainer.Panel1.DoubleClick
+        If IsNothing(AdapterInterface) Then Exit Sub
         AdapterInterface.Identify()
     End Sub
 
     Private Sub SetAliasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SetAliasToolStripMenuItem.Click
+        If IsNothing(AdapterInterface) Then Exit Sub
         Dim NewvalInput As String
 
         ' InputBox returns "" on Cancel, which changes nothing. Only a single space is rejected;
@@ -271,6 +273,7 @@ Public Class MissionCommInterfaceSelectControl
     ''' The timer stops so its title refresh does not overwrite the firmware progress text.
     ''' </summary>
     Private Sub UpdateFirmwareToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles UpdateFirmwareToolStripMenuItem.Click
+        If IsNothing(AdapterInterface) Then Exit Sub
         UpdateLabelsAndControlsTimer.Enabled = False
         ' Confirm we can actually perform a firmware update first...        
         If ((AdapterInterface.Config.ProjectId.Flags >> 6) And &H1) > 0 Then
@@ -291,6 +294,7 @@ Public Class MissionCommInterfaceSelectControl
     End Sub
 
     Private Sub Position1Button_Click(sender As Object, e As EventArgs) Handles SerialInterfaceSelectButton.Click, EthernetInterfaceSelectButton.Click, DisconnectButton.Click
+        If IsNothing(AdapterInterface) Then Exit Sub
         Dim SenderButton As Button
 
         SenderButton = sender

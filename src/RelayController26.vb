@@ -93,8 +93,8 @@ Public Class RelayController26
         UpdateLabelsAndControlsTimer.Enabled = False
         UpdateLabelsAndControlsTimer = Nothing
         ' Setting a WithEvents field to Nothing detaches its Handles handlers, so no further
-        ' adapter events reach this control. After this call, IsConnected and the menu handlers
-        ' must not run, because they dereference AdapterInterface.
+        ' adapter events reach this control. After this call, IsConnected must not run, because it
+        ' dereferences AdapterInterface, and the menu handlers do nothing.
         AdapterInterface = Nothing
 
         DeviceMonitorAndControlGroupBox.Text = String.Format("{0}: [Disconnected]", MyId + 1)
@@ -234,6 +234,7 @@ Public Class RelayController26
     ' ************************************************************************************************
     ' Menu Item Click Events
     Private Sub SetAliasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SetAliasToolStripMenuItem.Click
+        If IsNothing(AdapterInterface) Then Exit Sub
         Dim ExistingName As String = VariousGlobalFunctionsAndSuch.BytestoSanitizedString(AdapterInterface.Config.DeviceAlias)
 
         Dim MyString As String = InputBox("Set Unit Alias", "Unit Alias", ExistingName)
@@ -302,6 +303,7 @@ Public Class RelayController26
         End If
     End Sub
     Private Sub UpdateFirmwareToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles UpdateFirmwareToolStripMenuItem.Click
+        If IsNothing(AdapterInterface) Then Exit Sub
 
         ' Disabling the timer stops the tick handler from rewriting the title every 250 ms, which
         ' would replace the "Firmware Update - n%" text. Nothing in this class enables it again.

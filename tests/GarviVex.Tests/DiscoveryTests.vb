@@ -41,13 +41,26 @@ Public Class DiscoveryTests
                 SendDeviceChange(Main)
                 Assert.True(WaitFor(Function() UnitControls(Main).Count = 1))
                 Assert.IsType(Of GarviVex.MissionCommInterfaceSelectControl)(UnitControls(Main)(0))
+                ' What the user still does on the pruned panel does nothing.
+                DoubleClick(Leaving.IfStatusSplitContainer.Panel1)
+                DoubleClick(Leaving.AdapterStatusColorsSplitContainer.Panel1)
+                Drag(Leaving.FrequencySelectTrackbar, 120)
 
                 Boards.Start("switch", "COM23", "Arriving")
                 ListBoards("COM22", "COM23")
                 SendDeviceChange(Main)
                 Assert.True(WaitFor(Function() UnitControls(Main).Count = 2))
-                Assert.IsType(Of GarviVex.MiniWaveguideSwitchControl)(UnitControls(Main)(1))
+                Dim Arriving = CType(UnitControls(Main)(1), GarviVex.MiniWaveguideSwitchControl)
                 Assert.Equal(UnitControls(Main)(0).Parent.Height, UnitControls(Main)(1).Parent.Top)
+                ' The staying unit is number 2, so the new one takes 3, and pruning it removes its own panel.
+                Assert.True(WaitFor(Function() Arriving.DeviceMonitorAndControlGroupBox.Text = "3:Arriving [COM23]"))
+                Boards.StopBoard("COM23")
+                Assert.True(WaitFor(Function() Not Arriving.IsConnected()))
+                SendDeviceChange(Main)
+                Assert.True(WaitFor(Function() UnitControls(Main).Count = 1))
+                Assert.IsType(Of GarviVex.MissionCommInterfaceSelectControl)(UnitControls(Main)(0))
+                Arriving.Position2Button.PerformClick()
+                DoubleClick(Arriving.AdapterStatusColorsSplitContainer.Panel1)
             End Using
         End Using
     End Sub

@@ -43,6 +43,28 @@ Public Class PanelTests
     End Sub
 
     <Fact>
+    Public Sub AnIfAdapterReportingAFrequencyAndLevelBeyondThePanelsRangeStillShowsItsStatus()
+        Using Boards As New BoardStandIns
+            Boards.Start("if", "COM62", "Beyond")
+            Dim Adapter As New GarviVex.IfAdapterInterfaceClass
+            Adapter.Connect("COM62")
+            Adapter.SetVcoFrequencyInMHz(0)
+            Adapter.SetAttenuation(32)
+            Adapter.IfEnable()
+            Assert.True(WaitFor(Function() Boards.Said("COM62", "command 33 01")))
+            Adapter.CloseComm()
+            ListBoards("COM62")
+            Using Running As New RunningMainForm
+                Dim Unit = CType(Panel(Running), GarviVex.IFAdapterInterfaceControl)
+                Assert.True(WaitFor(Function() Unit.IfStatusSplitContainer.Panel1.BackColor = IfEnabled))
+                Assert.Equal("Frequency: 0.00GHz", Unit.FrequencySelectGroupBox.Text)
+                Assert.Equal(90, Unit.FrequencySelectTrackbar.Value)
+                Assert.Equal("+8.00", CStr(Unit.OutputSettingDomainUpDown.SelectedItem))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub OnlyAnIfAdapterOfSubRevisionFourShowsFiftyMHzAndAnAttenuatorHasNoFrequency()
         Using Boards As New BoardStandIns
             Boards.Start("if", "COM52", "Four")
