@@ -321,7 +321,7 @@ Module VariousGlobalFunctionsAndSuch
     Function GetEpochTime() As UInteger
 
         Dim start As DateTime = New DateTime(1970, 1, 1)
-        Dim epochTimeSeconds As Integer = (Now() - start).TotalSeconds
+        Dim epochTimeSeconds As Integer = (DateTime.UtcNow - start).TotalSeconds
         Return epochTimeSeconds
     End Function
     Function StringToBytes(ByVal Data As String) As Byte()
