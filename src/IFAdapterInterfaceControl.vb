@@ -172,7 +172,6 @@ Public Class IFAdapterInterfaceControl
             ' The text is assigned only when it differs, so the title is not repainted on every
             ' tick.
             If NewDeviceMonitorAndControlGroupBoxText <> DeviceMonitorAndControlGroupBox.Text Then
-                Dim AdapterVcpPortName As String = AdapterInterface.GetAdapterVcpPortName()
                 DeviceMonitorAndControlGroupBox.Text = NewDeviceMonitorAndControlGroupBoxText
             End If
 

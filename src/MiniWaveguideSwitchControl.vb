@@ -216,8 +216,6 @@ Public Class MiniWaveguideSwitchControl
         ' always replaces the constructor's title.
         If DeviceMonitorAndControlGroupBox.Text <> TempDebugLabel Then
 
-            Dim LStaticVariable As String = AdapterInterface.GetAdapterVcpPortName
-
             DeviceMonitorAndControlGroupBox.Text = TempDebugLabel
 
         End If

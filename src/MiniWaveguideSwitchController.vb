@@ -369,7 +369,6 @@ Public Class MiniWaveguideSwitchController
     ''' </summary>
     Private Sub ApplicationFirmwareUpdateFromServer(ByVal ProjectId As Byte, ByVal ProjectSubId As Byte, ByVal Revision As Byte)
         Dim ProgressPercentage As Integer = 0
-        Dim OldProgressPercentage As Integer = 0
         Dim BinaryImage() As Byte
         Dim BootloaderController As sFlashReadPacket
         Dim PacketSize As UInt32 = 64

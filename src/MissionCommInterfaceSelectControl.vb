@@ -102,7 +102,6 @@ Public Class MissionCommInterfaceSelectControl
         ' Static keeps this flag between ticks, so a tick that starts while another is still
         ' running returns at once.
         Static TimerIsLocked As Boolean = False
-        Dim CommPortName As String
         Dim AdapterTitleNameString As String
         Dim InterfaceStatusText As String
 
@@ -134,7 +133,6 @@ Public Class MissionCommInterfaceSelectControl
 
         ' The text is set only when it changes, to avoid flicker on every tick.
         If DeviceMonitorAndControlGroupBox.Text <> AdapterTitleNameString Then
-            CommPortName = AdapterInterface.GetAdapterVcpPortName
             DeviceMonitorAndControlGroupBox.Text = AdapterTitleNameString
         End If
 
@@ -286,11 +284,9 @@ Public Class MissionCommInterfaceSelectControl
 
     Private Sub AdapterStatusColorsSplitContainerPanel1MouseHoverHandler(sender As Object, e As EventArgs) Handles AdapterStatusColorsSplitContainer.Panel1.MouseHover
         Dim SplitterContainerPanelObject As SplitterPanel = sender
-        Dim ToolTipLabel As String = ""
-        Dim ToolTindSummaryText As String = ("Double Click to Identify Adapter")
 
-        SettingsToolTip.ToolTipTitle = ToolTipLabel
-        SettingsToolTip.SetToolTip(SplitterContainerPanelObject, ToolTindSummaryText)
+        SettingsToolTip.ToolTipTitle = ""
+        SettingsToolTip.SetToolTip(SplitterContainerPanelObject, "Double Click to Identify Adapter")
     End Sub
 
     Private Sub Position1Button_Click(sender As Object, e As EventArgs) Handles SerialInterfaceSelectButton.Click, EthernetInterfaceSelectButton.Click, DisconnectButton.Click

@@ -213,9 +213,7 @@ Public Class MissionCommInterfaceSelectionAdapter
         ReDim HexFileContents(0 To FlashSize - 1)
 
         Try
-            Dim gg As UInt32
-            gg = ProcessFlashStartAddressOffset
-            VariousGlobalFunctionsAndSuch.GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, HexFileContents, gg)
+            VariousGlobalFunctionsAndSuch.GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, HexFileContents, ProcessFlashStartAddressOffset)
             ' The server version is the 12 characters stored at FirmwareStringAddress in the
             ' downloaded image, the same length as the device string it is compared with.
             For LoopIndex = 0 To 11
@@ -341,10 +339,8 @@ Public Class MissionCommInterfaceSelectionAdapter
         RaiseEvent FirmwareUpdateEventStatus("Serial Download: Preparing File...", ProgressPercentage)
         ReDim HexFileContents(0 To FlashSize - 1)
 
-        Dim gg As UInt32
-        gg = ProcessFlashStartAddressOffset
         Try
-            VariousGlobalFunctionsAndSuch.GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, HexFileContents, gg)
+            VariousGlobalFunctionsAndSuch.GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, HexFileContents, ProcessFlashStartAddressOffset)
         Catch
             ' A failed download ends the update here. The board stays in its bootloader, and
             ' polling and a later update can go on.

@@ -162,7 +162,6 @@ Public Class RelayController26
         ' The text is compared before assigning so the title is not repainted on every 250 ms
         ' tick.
         If DeviceMonitorAndControlGroupBox.Text <> MyString Then
-            Dim MyAlias As String = AdapterInterface.GetAdapterVcpPortName
             DeviceMonitorAndControlGroupBox.Text = MyString
         End If
 

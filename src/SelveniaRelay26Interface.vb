@@ -283,13 +283,9 @@ Public Class SelveniaRelay26Interface
     Private Sub ApplicationFirmwareUpdateFromServer(ByVal ProjectId As Byte, ProjectSubId As Byte, Revision As Byte)
         Dim UpdateProgress As Integer = 0
         Dim BytesLeft As UInt32
-        Dim BlockRemainder As UInt32
         Dim BlockSize As UInt32
         Dim BaseAddress As UInt32
-        Dim RemainderBuffer As Byte()
         Dim BlockHeader As sFlashReadPacket
-        Dim RemainderBufferIndex As UInt32
-        Dim BlockIndex As UInt32
 
         ' DoEvents in the flash loop can re-enter this method, so a second call returns without
         ' doing anything.

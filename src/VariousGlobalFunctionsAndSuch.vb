@@ -102,7 +102,6 @@ Module VariousGlobalFunctionsAndSuch
 
     Function EnumerateDevices(DeviceIndex As UInteger, ClassName As String, DeviceName As StringBuilder) As Integer
         Dim mClassGuidSize As UInteger = &H0
-        Dim mDeviceListGuid As Guid = Guid.Empty
         Dim mDeviceListGuidArray(0) As Guid
         Dim mDevInfoHandle As IntPtr
         Dim DevInfoData As SP_DEVINFO_DATA = New SP_DEVINFO_DATA
@@ -377,7 +376,6 @@ Module VariousGlobalFunctionsAndSuch
                         Data.ExtendedLinearAddress = ("&h" + line.Substring(9, Data.ByteCount * 2)) << 16
                         Data.CheckSum = "&h" + line.Substring(line.Length - 2, 2)
                     Case Else
-                        Dim hi As String = "DEBUG"
                 End Select
             Loop
         End Using
@@ -398,7 +396,6 @@ Module VariousGlobalFunctionsAndSuch
 
     Function CompareFirmwareToServerVersion(ByVal HexFileFirmwareVersion As String, ByVal UnitFirmwareVersion As String) As Boolean
         Dim FirmwareNeedsRefresh As Boolean = False
-        Dim ExtractedInt As String = ""
         'Firmware version looks like this 20343011
         'parse it like this
         Dim DayHexFile As String = HexFileFirmwareVersion.Substring(6, 2)
@@ -670,7 +667,6 @@ Module VariousGlobalFunctionsAndSuch
         Dim mCurrentDevicesEnumerator As UInteger = GetPortIndexUsingName(PortName)
         Dim mClassGuidSize As UInteger = &H0 ' Needed for call to SetupDiClassGuidsFromNameA
 
-        Dim mDeviceListGuid As Guid = Guid.Empty
         Dim mDeviceListGuidArray(0) As Guid ' Needed for call to SetupDiClassGuidsFromNameA
         Dim mDevInfoHandle As IntPtr
 
