@@ -76,21 +76,21 @@ Public Class IFAdapterInterfaceControl
                 AdapterStatusColorsSplitContainer.Panel1.ForeColor = Color.FromKnownColor(KnownColor.ControlLight)
                 AdapterStatusColorsSplitContainer.Panel1.BackColor = Color.FromKnownColor(KnownColor.ControlLight)
 
-                Dim ReportedFpgaId As SByte = AdapterInterface.GetAdapterType()
+                Dim ReportedAdapterType As SByte = AdapterInterface.GetAdapterType()
 
                 ' Type 5 marks an attenuator adapter, whose frequency slider is disabled on the
                 ' first status.
-                If ReportedFpgaId = 5 Then
+                If ReportedAdapterType = 5 Then
                     IsAttenuatorAdapter = True
                 End If
 
                 ' Bits 3 to 5 of ProjectId.Flags. For example, Flags = &H20 gives (32 >> 3) And 7
                 ' = 4.
-                Dim ConnectedAdapterIdInComboBoxArrayReadBack As Byte = (AdapterInterface.Config.ProjectId.Flags >> 3) And 7
+                Dim AdapterSubRevision As Byte = (AdapterInterface.Config.ProjectId.Flags >> 3) And 7
 
-                ' The 50 MHz panel is shown only when both the reported type and the read-back id
+                ' The 50 MHz panel is shown only when both the reported type and the sub-revision
                 ' equal 4.
-                If ReportedFpgaId = 4 And ConnectedAdapterIdInComboBoxArrayReadBack = 4 Then
+                If ReportedAdapterType = 4 And AdapterSubRevision = 4 Then
                     ' If the attached device is IF, open all status outputs
                     IfStatusSplitContainer.Panel2Collapsed = False
                     ReferenceTypeSplitContainer.Panel2Collapsed = False
@@ -311,17 +311,17 @@ Public Class IFAdapterInterfaceControl
 
             ' For example, "+5.00" sends 3 and "-23.75" sends 31.75, so the values sent run from 0
             ' to 31.75.
-            Dim NewSelectedIndexaddress As Decimal = 8 - CDec(Domainupdown.SelectedItem)
+            Dim NewAttenuation As Decimal = 8 - CDec(Domainupdown.SelectedItem)
 
-            AdapterInterface.SetAttenuation(NewSelectedIndexaddress)
+            AdapterInterface.SetAttenuation(NewAttenuation)
         End If
     End Sub
 
     Private Sub SetAliasToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SetAliasToolStripMenuItem.Click
         If IsNothing(AdapterInterface) Then Exit Sub
-        Dim CurrentlySetAlais As String = VariousGlobalFunctionsAndSuch.BytestoSanitizedString(AdapterInterface.Config.DeviceAlias)
+        Dim CurrentlySetAlias As String = VariousGlobalFunctionsAndSuch.BytestoSanitizedString(AdapterInterface.Config.DeviceAlias)
 
-        Dim CurrentDeviceNewAliasFromDialogueBox As String = InputBox("Set Unit Alias", "Unit Alias", CurrentlySetAlais, -1, -1)
+        Dim CurrentDeviceNewAliasFromDialogueBox As String = InputBox("Set Unit Alias", "Unit Alias", CurrentlySetAlias, -1, -1)
         ' A single space is rejected with a message.
         If CurrentDeviceNewAliasFromDialogueBox = " " Then
             MessageBox.Show("Please enter valid alias")

@@ -196,16 +196,16 @@ Public Class MiniWaveguideSwitchControl
 
         End If
 
-        Dim TempDebugLabel As String
+        Dim NewDeviceMonitorAndControlGroupBoxText As String
 
         ' Update labels if they need updating if they don't need updating leave them alone so the mouse pointer text selection isn't toast
         If FirmwareUpdateAvailableFlag Then
-            TempDebugLabel = String.Format("{0}:{1} [{2}] - Firmware Update Available",
+            NewDeviceMonitorAndControlGroupBoxText = String.Format("{0}:{1} [{2}] - Firmware Update Available",
                                            MyId + 1,
                                            BytestoSanitizedString(AdapterInterface.Config.DeviceAlias),
                                            AdapterInterface.GetAdapterVcpPortName)
         Else
-            TempDebugLabel = String.Format("{0}:{1} [{2}]",
+            NewDeviceMonitorAndControlGroupBoxText = String.Format("{0}:{1} [{2}]",
                                            MyId + 1,
                                            BytestoSanitizedString(AdapterInterface.Config.DeviceAlias),
                                            AdapterInterface.GetAdapterVcpPortName)
@@ -214,9 +214,9 @@ Public Class MiniWaveguideSwitchControl
         ' Text is compared before it is set, so an unchanged title is not rewritten. The tick's
         ' "{0}:{1}" form has no space after the colon, unlike the constructor's, so the first tick
         ' always replaces the constructor's title.
-        If DeviceMonitorAndControlGroupBox.Text <> TempDebugLabel Then
+        If DeviceMonitorAndControlGroupBox.Text <> NewDeviceMonitorAndControlGroupBoxText Then
 
-            DeviceMonitorAndControlGroupBox.Text = TempDebugLabel
+            DeviceMonitorAndControlGroupBox.Text = NewDeviceMonitorAndControlGroupBoxText
 
         End If
 

@@ -370,7 +370,7 @@ Public Class MiniWaveguideSwitchController
     Private Sub ApplicationFirmwareUpdateFromServer(ByVal ProjectId As Byte, ByVal ProjectSubId As Byte, ByVal Revision As Byte)
         Dim ProgressPercentage As Integer = 0
         Dim BinaryImage() As Byte
-        Dim BootloaderController As sFlashReadPacket
+        Dim FlashPacket As sFlashReadPacket
         Dim PacketSize As UInt32 = 64
         Dim AddressIndex As UInt32
         Dim EndOfFirmware As UInt32
@@ -398,8 +398,8 @@ Public Class MiniWaveguideSwitchController
         BootloaderPrepareFlashSectors()
 
         'Start off with a blank packet with no data in it and variables set up before sending a command to the bootloader
-        BootloaderController = New sFlashReadPacket()
-        ReDim BootloaderController.Buffer(&H40 - 1)
+        FlashPacket = New sFlashReadPacket()
+        ReDim FlashPacket.Buffer(&H40 - 1)
 
         ' Writing runs from &H08009800 up to, but not including, &H08020000. That is 92160 bytes,
         ' or 1440 packets of 64 bytes.
@@ -409,26 +409,26 @@ Public Class MiniWaveguideSwitchController
         ' A close of the port (ForcedClose) ends writing.
         While AddressIndex < EndOfFirmware And ForcedClose = False
 
-            BootloaderController.Address = AddressIndex
+            FlashPacket.Address = AddressIndex
 
             If (EndOfFirmware - AddressIndex) < PacketSize Then
                 PacketSize = EndOfFirmware - AddressIndex
             End If
 
-            Buffer.BlockCopy(BinaryImage, CInt(BootloaderController.Address - ProcessFlashStartAddressOffset), BootloaderController.Buffer, 0, PacketSize)
+            Buffer.BlockCopy(BinaryImage, CInt(FlashPacket.Address - ProcessFlashStartAddressOffset), FlashPacket.Buffer, 0, PacketSize)
 
             ' A full packet is sent as 4 address bytes plus 64 data bytes, 68 in all. When the
             ' payload clashes with the framing, the size halves (64, 32, 16 and so on) and the
             ' same address is tried again.
-            If IsAnAllFFFirmwarePacket(BootloaderController.Buffer, PacketSize) = False Then
+            If IsAnAllFFFirmwarePacket(FlashPacket.Buffer, PacketSize) = False Then
                 'Only send a command to the bootloader when the packet isn't filled by an empty firmware image, since we just blanket-erased the chip with the erase all command when we want to start a firmware update.
 
-                If ChecksumComplicationCharactersPresent(sInstruction.CMD_PROGRAM_PAGE, BootloaderController, CUInt(Marshal.SizeOf(Of UInt32)(BootloaderController.Address) + PacketSize)) Then
+                If ChecksumComplicationCharactersPresent(sInstruction.CMD_PROGRAM_PAGE, FlashPacket, CUInt(Marshal.SizeOf(Of UInt32)(FlashPacket.Address) + PacketSize)) Then
                     'This is interferring with the checksum of the serial protocol, reduce the packet size and try again. (Bytes 00-07 have checksum interference from the serial protocol as they are start-of-message characters)
                     PacketSize = 0.5 * PacketSize
                 Else
                     'Programming Page: Send a command to the bootloader to program the current selection.
-                    SendBinaryCommandWithRetry(sInstruction.CMD_PROGRAM_PAGE, BootloaderController, CUInt(Marshal.SizeOf(Of UInt32)(BootloaderController.Address) + PacketSize), ProgramPageCommandSuccess)
+                    SendBinaryCommandWithRetry(sInstruction.CMD_PROGRAM_PAGE, FlashPacket, CUInt(Marshal.SizeOf(Of UInt32)(FlashPacket.Address) + PacketSize), ProgramPageCommandSuccess)
 
                     AddressIndex = AddressIndex + PacketSize
                     ' The reduced size applies to one packet only.
@@ -577,15 +577,15 @@ Public Class MiniWaveguideSwitchController
             ApplicationFirmwareUpdateFromServer(requestedFirmwareVersionProjectId, requestedFirmwareVersionProjectSubId, requestedFirmwareVersionProjectRev)
         Else
             'Now Get the firmware revision from the local file system
-            Dim FirmwareYYWW As UInt16 = CUShort(Config.ProjectId.FirmwareDateCode And &HFFF)
+            Dim FirmwareYear As UInt16 = CUShort(Config.ProjectId.FirmwareDateCode And &HFFF)
             ' FirmwareDateCode packs three fields: bits 0 to 11, bits 12 to 15, and bits 16 to 20.
-            Dim FirmwareDD As Byte = CByte((Config.ProjectId.FirmwareDateCode >> 12) And &HF)
-            Dim FirmwareMM As Byte = CByte((Config.ProjectId.FirmwareDateCode >> 16) And &H1F)
+            Dim FirmwareMonth As Byte = CByte((Config.ProjectId.FirmwareDateCode >> 12) And &HF)
+            Dim FirmwareDay As Byte = CByte((Config.ProjectId.FirmwareDateCode >> 16) And &H1F)
 
             ' The result is always 12 characters: 4 + 2 + 2 digits, then two hex digits of project
             ' ID, then one each of sub ID and revision. For example, fields 2118, 5 and 3 with IDs
             ' &HA6, 1 and 2 give "21180503A612".
-            Dim FirmwareVersionString As String = FirmwareYYWW.ToString("d4", ci) + FirmwareDD.ToString("d2", ci) + FirmwareMM.ToString("d2", ci) + requestedFirmwareVersionProjectId.ToString("X2", ci) + requestedFirmwareVersionProjectSubId.ToString("X1", ci) + requestedFirmwareVersionProjectRev.ToString("X1", ci)
+            Dim FirmwareVersionString As String = FirmwareYear.ToString("d4", ci) + FirmwareMonth.ToString("d2", ci) + FirmwareDay.ToString("d2", ci) + requestedFirmwareVersionProjectId.ToString("X2", ci) + requestedFirmwareVersionProjectSubId.ToString("X1", ci) + requestedFirmwareVersionProjectRev.ToString("X1", ci)
 
             'See if we need to update from a firmware server on the internet
             CheckServerForFirmwareUpdate(FirmwareVersionString)

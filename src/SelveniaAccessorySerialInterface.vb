@@ -247,7 +247,7 @@ Public Class SelveniaAccessorySerialInterface
         End While
     End Sub
 
-    Private Sub MessageAvailableTimer_Tick(sender As Object, e As EventArgs) Handles SerialDataProcessingTimer.Elapsed
+    Private Sub SerialDataProcessingTimer_Elapsed(sender As Object, e As EventArgs) Handles SerialDataProcessingTimer.Elapsed
 
         ' Elapsed can fire again while a tick is still running. This flag, tested and set in one
         ' step, makes the overlapping call return at once.

@@ -189,7 +189,7 @@ Module VariousGlobalFunctionsAndSuch
 
 #Region "Struct to Byte and Bytes to Struct"
     Sub RawBytesToStructure(ByRef RawData() As Byte, ByRef pStructure As Object)
-        pStructure = BuildString(RawData, pStructure.GetType())
+        pStructure = BuildStructure(RawData, pStructure.GetType())
 
     End Sub
 
@@ -273,9 +273,9 @@ Module VariousGlobalFunctionsAndSuch
 
 
 #Region "Anything routine"
-    Function BuildString(ByVal Buff() As Byte, ByVal MyType As System.Type) As Object
+    Function BuildStructure(ByVal Buff() As Byte, ByVal MyType As System.Type) As Object
         Dim ptr As System.Runtime.InteropServices.GCHandle = System.Runtime.InteropServices.GCHandle.Alloc(Buff, System.Runtime.InteropServices.GCHandleType.Pinned)
-        BuildString = System.Runtime.InteropServices.Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), MyType)
+        BuildStructure = System.Runtime.InteropServices.Marshal.PtrToStructure(ptr.AddrOfPinnedObject(), MyType)
         ptr.Free()
     End Function
 #End Region
@@ -305,7 +305,7 @@ Module VariousGlobalFunctionsAndSuch
             RawBytes(i) = UpperNibble << 4 Or NibbleData
 
         Next i
-        StructureReference = BuildString(RawBytes, StructureReference.GetType)
+        StructureReference = BuildStructure(RawBytes, StructureReference.GetType)
 
     End Sub
 #End Region
@@ -331,7 +331,7 @@ Module VariousGlobalFunctionsAndSuch
         Dim RawBytes(Length - 1) As Byte
         'fill that up with the value
         MemSet(RawBytes, Value, Length)
-        pStructure = BuildString(RawBytes, pStructure.GetType)
+        pStructure = BuildStructure(RawBytes, pStructure.GetType)
     End Sub
 
     Sub GetHexFileAndParseToBuffer(ByVal ProjectId As Byte, ByVal ProjectSubId As Byte, ByVal Revision As Byte, ByRef pBuffer() As Byte, BufferOffsetToSubtractOut As UInteger)
@@ -586,19 +586,19 @@ Module VariousGlobalFunctionsAndSuch
     End Function
 
     Function ReturnFirstIntInString(InputString As String) As Integer
-        Dim ExtractedFloat As Integer = -1
+        Dim ExtractedInteger As Integer = -1
         Dim pattern As String = "([-+]?\d*\.\d+|\d+)" 'match any float value https://stackoverflow.com/questions/14379430/regex-tester-for-float-number
         Dim pieces() As String = Regex.Split(InputString, pattern)
         For Each piece As String In pieces
             If piece.Length > 0 Then
                 If IsNumeric(piece) Then
-                    ExtractedFloat = CInt(piece)
+                    ExtractedInteger = CInt(piece)
                     Exit For
                 End If
 
             End If
         Next
-        Return ExtractedFloat
+        Return ExtractedInteger
     End Function
 
 
