@@ -370,7 +370,7 @@ Public Class IfAdapterInterfaceClass
                         ParseStructureData(ReceiveBuffer, Config, Marshal.SizeOf(GetType(sConfig)))
 
                         '' Configure the adapter type based on the project id in the config
-                        AdapterType = (Config.ProjectId.Flags And &H7S)
+                        AdapterType = (Config.ProjectId.Flags And &H7)
 
                         ' AdapterType is the low three bits of Flags, the same bits
                         ' GetFirmwareVersionString reports as the revision.
@@ -389,7 +389,7 @@ Public Class IfAdapterInterfaceClass
                         ParseStructureData(ReceiveBuffer, Config.ProjectId, Marshal.SizeOf(GetType(sProjectInfo)))
 
                         '' Configure the adapter type based on the project id in the config
-                        AdapterType = (Config.ProjectId.Flags And &H7S)
+                        AdapterType = (Config.ProjectId.Flags And &H7)
 
                         ' This is set in the bootloader too, so the timer stops requesting config
                         ' and GetAdapterType can return the type.
@@ -440,7 +440,7 @@ Public Class IfAdapterInterfaceClass
     Public Function IsInBootloader() As Boolean
 
         ' Bit 6 of Flags is set while the device runs its bootloader.
-        Return ((Config.ProjectId.Flags >> 6) And &H1S) > 0
+        Return ((Config.ProjectId.Flags >> 6) And &H1) > 0
 
     End Function
 
@@ -453,11 +453,11 @@ Public Class IfAdapterInterfaceClass
     Public Function GetFirmwareVersionString() As String
 
         Dim AdapterProjectId As Byte = (Config.ProjectId.ProjectId)
-        Dim AdapterRevision As Byte = (Config.ProjectId.Flags And &H7S)
-        Dim AdapterSubRevision As Byte = (Config.ProjectId.Flags >> 3) And &H7S
-        Dim DateCodeYear As UInt16 = (Config.ProjectId.FirmwareDateCode And &HFFFS)
-        Dim DateCodeMonth As Byte = (Config.ProjectId.FirmwareDateCode >> 12) And &HFS
-        Dim DateCodeDay As Byte = (Config.ProjectId.FirmwareDateCode >> 16) And &H1FS
+        Dim AdapterRevision As Byte = (Config.ProjectId.Flags And &H7)
+        Dim AdapterSubRevision As Byte = (Config.ProjectId.Flags >> 3) And &H7
+        Dim DateCodeYear As UInt16 = (Config.ProjectId.FirmwareDateCode And &HFFF)
+        Dim DateCodeMonth As Byte = (Config.ProjectId.FirmwareDateCode >> 12) And &HF
+        Dim DateCodeDay As Byte = (Config.ProjectId.FirmwareDateCode >> 16) And &H1F
 
         ' This builds the 12-character string the firmware check parses. It is the year (4 digits,
         ' bits 0-11), month (2, bits 12-15), day (2, bits 16-20), project id (2 hex), revision (1
@@ -475,8 +475,8 @@ Public Class IfAdapterInterfaceClass
 
     Public Sub CheckForFirmwareUpdate()
         Dim AdapterProjectId As Byte = (Config.ProjectId.ProjectId)
-        Dim AdapterRevision As Byte = (Config.ProjectId.Flags And &H7S)
-        Dim AdapterSubRevision As Byte = (Config.ProjectId.Flags >> 3) And &H7S
+        Dim AdapterRevision As Byte = (Config.ProjectId.Flags And &H7)
+        Dim AdapterSubRevision As Byte = (Config.ProjectId.Flags >> 3) And &H7
 
         ' In the bootloader the image is flashed straight away. Otherwise only a check runs, and
         ' FirmwareUpdateAvailable is raised when the comparison reports an update.

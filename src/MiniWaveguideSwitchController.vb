@@ -248,7 +248,7 @@ Public Class MiniWaveguideSwitchController
         If (FlashSize) Then
             ReDim FirmwareBinaryBuffer(FlashSize - 1)
             Try
-                GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, FirmwareBinaryBuffer, CType(ProcessFlashStartAddressOffset, UInt32))
+                GetHexFileAndParseToBuffer(ProjectId, ProjectSubId, Revision, FirmwareBinaryBuffer, ProcessFlashStartAddressOffset)
                 ' The twelve characters at FirmwareStringAddress are compared with the local
                 ' 12-character version string.
                 For ByteIndex = 0 To 11
@@ -266,7 +266,7 @@ Public Class MiniWaveguideSwitchController
 
     Private Sub FirmwareCheckBackgroundWorker_WorkerDoWork(sender As Object, e As DoWorkEventArgs) Handles FirmwareUpdateCheckBackgroundWorker.DoWork
         Dim FirmwareUpdateAvaiableFromServer As Boolean = False
-        Dim FirmwareVersionAsString As String = CStr(e.Argument)
+        Dim FirmwareVersionAsString As String = e.Argument
         ' These offsets match the layout built in CheckForFirmwareUpdate. Characters 8 and 9 are
         ' the project ID, 10 is the sub ID and 11 is the revision, all parsed as hex.
         Dim requestedFirmwareVersionProjectId As Byte = CByte("&h" + FirmwareVersionAsString.Substring(8, 2))
@@ -283,7 +283,7 @@ Public Class MiniWaveguideSwitchController
 
     Private Sub FirmwareCheckBackgroundWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles FirmwareUpdateCheckBackgroundWorker.RunWorkerCompleted
         'Receive flag to indiciate if a firmware update is available on the server.
-        Dim result As Boolean = CBool(e.Result)
+        Dim result As Boolean = e.Result
 
         'set this as a memory variable for access later
         FirmwareUpdateExists = result
@@ -415,7 +415,7 @@ Public Class MiniWaveguideSwitchController
                 PacketSize = EndOfFirmware - AddressIndex
             End If
 
-            Buffer.BlockCopy(BinaryImage, CInt(FlashPacket.Address - ProcessFlashStartAddressOffset), FlashPacket.Buffer, 0, PacketSize)
+            Buffer.BlockCopy(BinaryImage, FlashPacket.Address - ProcessFlashStartAddressOffset, FlashPacket.Buffer, 0, PacketSize)
 
             ' A full packet is sent as 4 address bytes plus 64 data bytes, 68 in all. When the
             ' payload clashes with the framing, the size halves (64, 32, 16 and so on) and the
@@ -423,12 +423,12 @@ Public Class MiniWaveguideSwitchController
             If IsAnAllFFFirmwarePacket(FlashPacket.Buffer, PacketSize) = False Then
                 'Only send a command to the bootloader when the packet isn't filled by an empty firmware image, since we just blanket-erased the chip with the erase all command when we want to start a firmware update.
 
-                If ChecksumComplicationCharactersPresent(sInstruction.CMD_PROGRAM_PAGE, FlashPacket, CUInt(Marshal.SizeOf(Of UInt32)(FlashPacket.Address) + PacketSize)) Then
+                If ChecksumComplicationCharactersPresent(sInstruction.CMD_PROGRAM_PAGE, FlashPacket, Marshal.SizeOf(Of UInt32)(FlashPacket.Address) + PacketSize) Then
                     'This is interferring with the checksum of the serial protocol, reduce the packet size and try again. (Bytes 00-07 have checksum interference from the serial protocol as they are start-of-message characters)
                     PacketSize = 0.5 * PacketSize
                 Else
                     'Programming Page: Send a command to the bootloader to program the current selection.
-                    SendBinaryCommandWithRetry(sInstruction.CMD_PROGRAM_PAGE, FlashPacket, CUInt(Marshal.SizeOf(Of UInt32)(FlashPacket.Address) + PacketSize), ProgramPageCommandSuccess)
+                    SendBinaryCommandWithRetry(sInstruction.CMD_PROGRAM_PAGE, FlashPacket, Marshal.SizeOf(Of UInt32)(FlashPacket.Address) + PacketSize, ProgramPageCommandSuccess)
 
                     AddressIndex = AddressIndex + PacketSize
                     ' The reduced size applies to one packet only.
@@ -461,7 +461,7 @@ Public Class MiniWaveguideSwitchController
 
     Private Sub ProcessAdapterReceiveBuffer(ByVal Command As Byte, ByRef ReceiveBuffer() As Byte, ByVal MessageLength As UInt16) Handles VcpInterface.IxtetroStyleUnitMessageReceived
 
-        Select Case CType(Command, sInstruction)
+        Select Case Command
 
             Case sInstruction.CMD_PROGRAM_PAGE
                 ProgramPageCommandSuccess = True
@@ -491,8 +491,8 @@ Public Class MiniWaveguideSwitchController
                     End If
 
                     ' AdapterType is the low three bits of the project flags.
-                    ParseStructureData(ReceiveBuffer, Config, CUShort(Marshal.SizeOf(GetType(sConfig))))
-                    AdapterType = CSByte(Config.ProjectId.Flags And 7)
+                    ParseStructureData(ReceiveBuffer, Config, Marshal.SizeOf(GetType(sConfig)))
+                    AdapterType = Config.ProjectId.Flags And 7
                     ConfigReceived = True
                     RaiseEvent ConfigUpdateReceived(Config)
 
@@ -505,14 +505,14 @@ Public Class MiniWaveguideSwitchController
 
                     ' A short reply carries only the project info. Config is zeroed first so that
                     ' no fields from an earlier full reply survive.
-                    InitializeStructureWithValue(Config, 0, CUShort(Marshal.SizeOf(GetType(sConfig))))
-                    ParseStructureData(ReceiveBuffer, Config.ProjectId, CUShort(Marshal.SizeOf(GetType(sProjectInfo))))
-                    AdapterType = CSByte(Config.ProjectId.Flags And 7)
+                    InitializeStructureWithValue(Config, 0, Marshal.SizeOf(GetType(sConfig)))
+                    ParseStructureData(ReceiveBuffer, Config.ProjectId, Marshal.SizeOf(GetType(sProjectInfo)))
+                    AdapterType = Config.ProjectId.Flags And 7
                     ConfigReceived = True
 
                     ' Bit 6 of the project flags reports that an update is wanted.
                     ' CheckForFirmwareUpdate tests the same bit to flash straight away.
-                    If ((CShort(Config.ProjectId.Flags >> 6) And 1) > 0) Then
+                    If ((Config.ProjectId.Flags >> 6) And 1) > 0 Then
                         RaiseEvent FirmwareUpdateAvailable()
                     End If
 
@@ -525,7 +525,7 @@ Public Class MiniWaveguideSwitchController
 
                 If MessageLength = (2 * (Marshal.SizeOf(GetType(sStatus)))) Then
                     'Valid Packet Size
-                    ParseStructureData(ReceiveBuffer, Config.Status, CUShort(Marshal.SizeOf(GetType(sStatus))))
+                    ParseStructureData(ReceiveBuffer, Config.Status, Marshal.SizeOf(GetType(sStatus)))
                     RaiseEvent StatusUpdateReceived(Config.Status)
 
                 Else
@@ -570,17 +570,17 @@ Public Class MiniWaveguideSwitchController
     Public Sub CheckForFirmwareUpdate()
         Dim requestedFirmwareVersionProjectId As Byte = Config.ProjectId.ProjectId
         ' The sub ID is flag bits 0 to 2, and the revision is bits 3 to 5.
-        Dim requestedFirmwareVersionProjectSubId As Byte = CByte(Config.ProjectId.Flags And &H7)
-        Dim requestedFirmwareVersionProjectRev As Byte = CByte((Config.ProjectId.Flags >> &H3) And &H7)
+        Dim requestedFirmwareVersionProjectSubId As Byte = Config.ProjectId.Flags And &H7
+        Dim requestedFirmwareVersionProjectRev As Byte = (Config.ProjectId.Flags >> &H3) And &H7
 
-        If ((CShort(Config.ProjectId.Flags >> 6) And 1) > 0) Then
+        If ((Config.ProjectId.Flags >> 6) And 1) > 0 Then
             ApplicationFirmwareUpdateFromServer(requestedFirmwareVersionProjectId, requestedFirmwareVersionProjectSubId, requestedFirmwareVersionProjectRev)
         Else
             'Now Get the firmware revision from the local file system
-            Dim FirmwareYear As UInt16 = CUShort(Config.ProjectId.FirmwareDateCode And &HFFF)
+            Dim FirmwareYear As UInt16 = Config.ProjectId.FirmwareDateCode And &HFFF
             ' FirmwareDateCode packs three fields: bits 0 to 11, bits 12 to 15, and bits 16 to 20.
-            Dim FirmwareMonth As Byte = CByte((Config.ProjectId.FirmwareDateCode >> 12) And &HF)
-            Dim FirmwareDay As Byte = CByte((Config.ProjectId.FirmwareDateCode >> 16) And &H1F)
+            Dim FirmwareMonth As Byte = (Config.ProjectId.FirmwareDateCode >> 12) And &HF
+            Dim FirmwareDay As Byte = (Config.ProjectId.FirmwareDateCode >> 16) And &H1F
 
             ' The result is always 12 characters: 4 + 2 + 2 digits, then two hex digits of project
             ' ID, then one each of sub ID and revision. For example, fields 2118, 5 and 3 with IDs
@@ -683,7 +683,7 @@ Public Class MiniWaveguideSwitchController
 
         Dim Index As Short = 0
         For Each CurrentCharacter As String In NewAliasString
-            NewAliasData.NewAlias(Index) = CByte(Asc(CurrentCharacter))
+            NewAliasData.NewAlias(Index) = Asc(CurrentCharacter)
             Index += 1
         Next
 

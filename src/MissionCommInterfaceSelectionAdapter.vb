@@ -368,7 +368,7 @@ Public Class MissionCommInterfaceSelectionAdapter
             End If
             ' The buffer index is the address minus the flash start, so index 0 corresponds to
             ' 0x08000000.
-            Buffer.BlockCopy(HexFileContents, CUInt(CurrentWriteFlashPacket.Address - ProcessFlashStartAddressOffset), CurrentWriteFlashPacket.Buffer, 0, BytesToWriteInThisPacket)
+            Buffer.BlockCopy(HexFileContents, CurrentWriteFlashPacket.Address - ProcessFlashStartAddressOffset, CurrentWriteFlashPacket.Buffer, 0, BytesToWriteInThisPacket)
 
             If Not VariousGlobalFunctionsAndSuch.IsAnAllFFFirmwarePacket(CurrentWriteFlashPacket.Buffer, BytesToWriteInThisPacket) Then
                 'Construct and send the packet to the device

@@ -271,13 +271,13 @@ Public Class SelveniaRelay26Interface
     End Sub
 
     Public Sub EnterBootloader()
-        VcpInterface.SendBinaryCommand(CByte(sInstruction.CMD_ENTER_LOADER), Nothing, 0)
+        VcpInterface.SendBinaryCommand(sInstruction.CMD_ENTER_LOADER, Nothing, 0)
     End Sub
     Private Sub ExitBootloader()
-        VcpInterface.SendBinaryCommand(CByte(sInstruction.CMD_EXIT_LOADER), Nothing, 0)
+        VcpInterface.SendBinaryCommand(sInstruction.CMD_EXIT_LOADER, Nothing, 0)
     End Sub
     Private Sub BootloaderPrepareFlashSectors()
-        SendBinaryCommandWithRetry(CByte(sInstruction.CMD_PREPARE_SECTORS), Nothing, 0, PrepareFlashCommandSuccess)
+        SendBinaryCommandWithRetry(sInstruction.CMD_PREPARE_SECTORS, Nothing, 0, PrepareFlashCommandSuccess)
     End Sub
 
     Private Sub ApplicationFirmwareUpdateFromServer(ByVal ProjectId As Byte, ProjectSubId As Byte, Revision As Byte)
@@ -348,7 +348,7 @@ Public Class SelveniaRelay26Interface
             End If
             ' Progress is measured from the flash start, not from the first written address. At
             ' &H8009800 it reads 38912 / 131072, which is about 30%. The last block gives 100%.
-            UpdateProgress = CInt((BaseAddress - ProcessFlashStartAddressOffset) / ((ProcessFlashStartAddressOffset + FlashSize) - ProcessFlashStartAddressOffset) * 100)
+            UpdateProgress = (BaseAddress - ProcessFlashStartAddressOffset) / ((ProcessFlashStartAddressOffset + FlashSize) - ProcessFlashStartAddressOffset) * 100
             RaiseEvent FirmwareUpdateEventStatus("Address: 0x" & BaseAddress.ToString("X8", ci), UpdateProgress)
             Application.DoEvents()
 
@@ -460,7 +460,7 @@ Public Class SelveniaRelay26Interface
         ' Polling pauses while flashing so config requests do not interleave with bootloader
         ' traffic.
         If Not FirmwareUpdateInProgress Then
-            VcpInterface.SendBinaryCommand(CByte(sInstruction.CMD_GET_CONFIG), Nothing, 0)
+            VcpInterface.SendBinaryCommand(sInstruction.CMD_GET_CONFIG, Nothing, 0)
         End If
     End Sub
 
@@ -471,7 +471,7 @@ Public Class SelveniaRelay26Interface
     Private Function RefreshConfig() As SByte
         RefreshConfig = -1
         ConfigReceived = False
-        VcpInterface.SendBinaryCommand(CByte(sInstruction.CMD_GET_CONFIG), Nothing, 0)
+        VcpInterface.SendBinaryCommand(sInstruction.CMD_GET_CONFIG, Nothing, 0)
         For ConfigReceiveAttemptIndex = 0 To 50
             Threading.Thread.Sleep(5)
             Application.DoEvents()
@@ -499,7 +499,7 @@ Public Class SelveniaRelay26Interface
         ' When a reply has already been seen, the cached alias is returned without asking the
         ' device again.
         If Not ConfigReceived Then
-            VcpInterface.SendBinaryCommand(CByte(sInstruction.CMD_GET_CONFIG), Nothing, 0)
+            VcpInterface.SendBinaryCommand(sInstruction.CMD_GET_CONFIG, Nothing, 0)
             ' If no reply arrives within the 51 waits, an empty string is returned.
             For ConfigReceiveAttemptIndex = 0 To 50
                 Threading.Thread.Sleep(5)
@@ -523,11 +523,11 @@ Public Class SelveniaRelay26Interface
             NewAliasString = NewAliasString.Substring(0, NewAlias.NewAlias.Length)
         End If
         Dim Index As Int16 = 0
-        For Each c In NewAliasString.ToString
+        For Each c In NewAliasString
             NewAlias.NewAlias(Index) = Asc(c)
             Index += 1
         Next
-        VcpInterface.SendBinaryCommand(CByte(sInstruction.CMD_SET_ALIAS), NewAlias, (Marshal.SizeOf(NewAlias)))
+        VcpInterface.SendBinaryCommand(sInstruction.CMD_SET_ALIAS, NewAlias, (Marshal.SizeOf(NewAlias)))
     End Sub
 
     Public Sub CheckForFirmwareUpdate()
