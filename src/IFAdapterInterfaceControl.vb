@@ -80,7 +80,7 @@ Public Class IFAdapterInterfaceControl
 
                 ' Type 5 marks an attenuator adapter, whose frequency slider is disabled on the
                 ' first status.
-                If ReportedAdapterType = 5 Then
+                If ReportedAdapterType = IfAdapterInterfaceClass.IF_ATTENUATOR_ADAPTER_TYPE Then
                     IsAttenuatorAdapter = True
                 End If
 
@@ -90,7 +90,7 @@ Public Class IFAdapterInterfaceControl
 
                 ' The 50 MHz panel is shown only when both the reported type and the sub-revision
                 ' equal 4.
-                If ReportedAdapterType = 4 And AdapterSubRevision = 4 Then
+                If ReportedAdapterType = IfAdapterInterfaceClass.IF_ADAPTER_TYPE And AdapterSubRevision = 4 Then
                     ' If the attached device is IF, open all status outputs
                     IfStatusSplitContainer.Panel2Collapsed = False
                     ReferenceTypeSplitContainer.Panel2Collapsed = False

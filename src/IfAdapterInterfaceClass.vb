@@ -29,8 +29,8 @@ Public Class IfAdapterInterfaceClass
 
     Dim AdapterType As SByte = -1
     Private FlashSize As Integer = &H20000 'Size of of the flash page in bytes. This will depend on the target Processor type.
-    Private ProcessFlashStartAddressOffset As Integer = &H8000000 'Start address of internal flash (0x08000000), for STM32F407VG
-    Private NewApplicationCodeAddress As Integer = &H9800 'Jump address from end of preloaded bootloader code (at address 0 of flash page) to new application code
+    Private ProcessFlashStartAddressOffset As Integer = STM32_STARTING_FLASH_ADDRESS 'Start address of internal flash (0x08000000), for STM32F407VG
+    Private NewApplicationCodeAddress As Integer = Stm32F0NewApplicationCodeAddress 'Jump address from end of preloaded bootloader code (at address 0 of flash page) to new application code
     Private FirmwareStringAddress As Integer = &HA000
 
     Private PrepareFlashCommandSuccess As Boolean = False
@@ -280,9 +280,9 @@ Public Class IfAdapterInterfaceClass
         BootloaderPrepareFlashSectors()
         'Prepare application data for writing to application flash section
         Dim FlashPacket As New sFlashReadPacket
-        ReDim FlashPacket.Buffer(63)
+        ReDim FlashPacket.Buffer(PACKET_SIZE - 1)
 
-        Dim PacketSize As UInt32 = 64
+        Dim PacketSize As UInt32 = PACKET_SIZE
         Dim ProgramAddress As UInt32 = ProcessFlashStartAddressOffset + NewApplicationCodeAddress
         Dim EndAddress As UInt32 = ProcessFlashStartAddressOffset + FlashSize
         ' Programming runs from 0x08009800 (flash start plus NewApplicationCodeAddress) up to
@@ -312,11 +312,11 @@ Public Class IfAdapterInterfaceClass
 
                     ProgramAddress += PacketSize
 
-                    PacketSize = 64                                  'restore block transfer size
+                    PacketSize = PACKET_SIZE                                  'restore block transfer size
                 End If
             Else
                 ProgramAddress += PacketSize
-                PacketSize = 64                                  'restore block transfer size
+                PacketSize = PACKET_SIZE                                  'restore block transfer size
             End If
 
             ' VB "/" divides as floating point and the assignment rounds to Integer. At 0x08010000

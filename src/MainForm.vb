@@ -11,10 +11,10 @@ Public Class MainForm
     ''' </summary>
     Private Const MAX_NUMBER_OF_UNITS As Byte = 16
     Private WithEvents CommPortScanTimer As New Timer
-    Private IfAdapterControlInterfaces(15) As IFAdapterInterfaceControl
-    Private MiniWaveguideSwitchControlInterfaces(15) As MiniWaveguideSwitchControl
-    Private MissionCommInterfaceSelectControlInterfaces(15) As MissionCommInterfaceSelectControl
-    Private RelayController26Interfaces(15) As RelayController26
+    Private IfAdapterControlInterfaces(MAX_NUMBER_OF_UNITS - 1) As IFAdapterInterfaceControl
+    Private MiniWaveguideSwitchControlInterfaces(MAX_NUMBER_OF_UNITS - 1) As MiniWaveguideSwitchControl
+    Private MissionCommInterfaceSelectControlInterfaces(MAX_NUMBER_OF_UNITS - 1) As MissionCommInterfaceSelectControl
+    Private RelayController26Interfaces(MAX_NUMBER_OF_UNITS - 1) As RelayController26
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
 
@@ -74,37 +74,37 @@ Public Class MainForm
 
 
                         Select Case (ProjectId)
-                            Case 167
+                            Case IfAdapterInterfaceClass.PROJECT_ID
 
-                                If AdapterType = 4 Then
+                                If AdapterType = IfAdapterInterfaceClass.IF_ADAPTER_TYPE Then
                                     'LML VCO On Demod
                                     If CounterToMax16Units < MAX_NUMBER_OF_UNITS Then
                                         SelveniaCircuitPortNotes.Add((CommPort, ProjectId, AdapterType))
                                         CounterToMax16Units += 1
                                     End If
-                                ElseIf AdapterType = 5 Then
+                                ElseIf AdapterType = IfAdapterInterfaceClass.IF_ATTENUATOR_ADAPTER_TYPE Then
                                     'LML VCO On Mod
                                     If CounterToMax16Units < MAX_NUMBER_OF_UNITS Then
                                         SelveniaCircuitPortNotes.Add((CommPort, ProjectId, AdapterType))
                                         CounterToMax16Units += 1
                                     End If
                                 End If
-                            Case 166
+                            Case SelveniaRelay26Interface.PROJECT_ID
 
-                                If AdapterType = 0 Then
+                                If AdapterType = SelveniaRelay26Interface.ADAPTER_TYPE Then
                                     'Relay Controller 26
                                     If CounterToMax16Units < MAX_NUMBER_OF_UNITS Then
                                         SelveniaCircuitPortNotes.Add((CommPort, ProjectId, AdapterType))
                                         CounterToMax16Units += 1
                                     End If
-                                ElseIf AdapterType = 1 Then
+                                ElseIf AdapterType = MiniWaveguideSwitchController.MINI_ADAPTER_TYPE Then
                                     'SPDT Controller (Mini Waveguide Switch Control)
 
                                     If CounterToMax16Units < MAX_NUMBER_OF_UNITS Then
                                         SelveniaCircuitPortNotes.Add((CommPort, ProjectId, AdapterType))
                                         CounterToMax16Units += 1
                                     End If
-                                ElseIf AdapterType = 2 Then
+                                ElseIf AdapterType = MissionCommInterfaceSelectionAdapter.MISSION_COMM_INTERFACE_SELECTION_ADAPTER_TYPE Then
                                     'Mission Comm Select Board
                                     If CounterToMax16Units < MAX_NUMBER_OF_UNITS Then
                                         SelveniaCircuitPortNotes.Add((CommPort, ProjectId, AdapterType))
@@ -184,7 +184,7 @@ Public Class MainForm
                 AdapterType = SelveniaCircuitPortNotes(I).AdapterType
 
                 Select Case (ProjectId)
-                    Case 167
+                    Case IfAdapterInterfaceClass.PROJECT_ID
 
                         ' Adapter types 4 and 5 both arrive here, because the discovery pass kept
                         ' only those two types for project 167. The first empty slot is taken. If
@@ -233,11 +233,11 @@ Public Class MainForm
 
                             End If
                         Next
-                    Case 166
+                    Case SelveniaRelay26Interface.PROJECT_ID
                         ' Only types 0, 1 and 2 can reach here, since discovery dropped any other
                         ' type for project 166.
                         Select Case (AdapterType)
-                            Case 0
+                            Case SelveniaRelay26Interface.ADAPTER_TYPE
                                 'Relay Controller 26
 
                                 For AdapterCounter = 0 To RelayController26Interfaces.Count - 1
@@ -272,7 +272,7 @@ Public Class MainForm
                                     End If
                                 Next
 
-                            Case 1
+                            Case MiniWaveguideSwitchController.MINI_ADAPTER_TYPE
                                 'SPDT Controller (Mini Waveguide Switch Control)
 
                                 For AdapterCounter = 0 To MiniWaveguideSwitchControlInterfaces.Count - 1
@@ -306,7 +306,7 @@ Public Class MainForm
 
                                     End If
                                 Next
-                            Case 2
+                            Case MissionCommInterfaceSelectionAdapter.MISSION_COMM_INTERFACE_SELECTION_ADAPTER_TYPE
                                 'Mission Comm Select Board
 
                                 For AdapterCounter = 0 To MissionCommInterfaceSelectControlInterfaces.Count - 1

@@ -253,7 +253,7 @@ Public Class MiniWaveguideSwitchControl
         End If
 
         ' Get Timespan value of next switch
-        Dim NextAutoSwitchTimeSpan = TimeSpan.FromTicks(CLng(AdapterInterface.Config.Status.AutomaticSwitchInterval) * 10000000)
+        Dim NextAutoSwitchTimeSpan = TimeSpan.FromTicks(CLng(AdapterInterface.Config.Status.AutomaticSwitchInterval) * TimeSpan.TicksPerSecond)
         ' The {0:g} format is applied to a string, so the output is TimeSpan's constant form. For
         ' example, 90 seconds shows "00:01:30" and 86400 shows "1.00:00:00". TimeSpan.Parse reads
         ' that form back.
@@ -309,11 +309,11 @@ Public Class MiniWaveguideSwitchControl
             LocalUtilityGroupBoxString = String.Format("Switch Count:{0}",
                                                        AdapterInterface.Config.Status.SwitchCount)
 
-            Dim LocalStateDuration = TimeSpan.FromTicks(CLng(AdapterInterface.Config.Status.SwitchToggleUtilityTimeSinceLastToggle) * 10000000)
+            Dim LocalStateDuration = TimeSpan.FromTicks(CLng(AdapterInterface.Config.Status.SwitchToggleUtilityTimeSinceLastToggle) * TimeSpan.TicksPerSecond)
 
             ' Run time is count times interval, in seconds. For example, 12 switches at 300 s each
             ' is 3600 s, shown as "01:00:00".
-            Dim LocalRunTime = TimeSpan.FromTicks(CLng(AdapterInterface.Config.Status.AutomaticSwitchCount * AdapterInterface.Config.Status.AutomaticSwitchInterval) * 10000000)
+            Dim LocalRunTime = TimeSpan.FromTicks(CLng(AdapterInterface.Config.Status.AutomaticSwitchCount * AdapterInterface.Config.Status.AutomaticSwitchInterval) * TimeSpan.TicksPerSecond)
 
             ' Update stuff
             LocalNaSelectGroupBoxString = String.Format("Auto-Switch Run-Time: {0:g}",
@@ -586,7 +586,7 @@ Public Class MiniWaveguideSwitchControl
         End If
 
         ' Get Timespan value of next switch
-        Dim TempInterval As TimeSpan = TimeSpan.FromTicks(CLng(AdapterInterface.Config.Status.AutomaticSwitchInterval) * 10000000)
+        Dim TempInterval As TimeSpan = TimeSpan.FromTicks(CLng(AdapterInterface.Config.Status.AutomaticSwitchInterval) * TimeSpan.TicksPerSecond)
         Dim LocalString As String = String.Format("{0:g}", TempInterval.ToString())
 
         Dim UserEntry = InputBox("Switch Interval [hh:mm:ss]", "Switch Interval", LocalString)

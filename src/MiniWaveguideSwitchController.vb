@@ -36,12 +36,12 @@ Public Class MiniWaveguideSwitchController
     ''' address minus ProcessFlashStartAddressOffset.
     ''' </summary>
     Private FlashSize As Integer = &H20000
-    Private ProcessFlashStartAddressOffset As Integer = &H8000000
+    Private ProcessFlashStartAddressOffset As Integer = STM32_STARTING_FLASH_ADDRESS
     ''' <summary>
     ''' Programming starts at this offset, so the first &amp;H9800 bytes of the image are never
     ''' written.
     ''' </summary>
-    Private NewApplicationCodeAddress As Integer = &H9800
+    Private NewApplicationCodeAddress As Integer = Stm32F0NewApplicationCodeAddress
     ''' <summary>
     ''' Twelve characters of the image's version string start at this offset.
     ''' </summary>
@@ -371,7 +371,7 @@ Public Class MiniWaveguideSwitchController
         Dim ProgressPercentage As Integer = 0
         Dim BinaryImage() As Byte
         Dim FlashPacket As sFlashReadPacket
-        Dim PacketSize As UInt32 = 64
+        Dim PacketSize As UInt32 = PACKET_SIZE
         Dim AddressIndex As UInt32
         Dim EndOfFirmware As UInt32
 
@@ -399,7 +399,7 @@ Public Class MiniWaveguideSwitchController
 
         'Start off with a blank packet with no data in it and variables set up before sending a command to the bootloader
         FlashPacket = New sFlashReadPacket()
-        ReDim FlashPacket.Buffer(&H40 - 1)
+        ReDim FlashPacket.Buffer(PACKET_SIZE - 1)
 
         ' Writing runs from &H08009800 up to, but not including, &H08020000. That is 92160 bytes,
         ' or 1440 packets of 64 bytes.
@@ -432,14 +432,14 @@ Public Class MiniWaveguideSwitchController
 
                     AddressIndex = AddressIndex + PacketSize
                     ' The reduced size applies to one packet only.
-                    PacketSize = 64     'Revert the packet size back to normal operation
+                    PacketSize = PACKET_SIZE     'Revert the packet size back to normal operation
 
                 End If
 
             Else
                 'Can keep the packet in its current state as nothing was modified
                 AddressIndex = AddressIndex + PacketSize
-                PacketSize = 64     'Revert the packet size back to normal operation
+                PacketSize = PACKET_SIZE     'Revert the packet size back to normal operation
 
             End If
 

@@ -99,8 +99,8 @@ Public Class MissionCommInterfaceSelectionAdapter
     End Enum
 #Region " Supporting Structure Types"
     Private FlashSize As Integer = &H20000
-    Private ProcessFlashStartAddressOffset As Integer = &H8000000
-    Private NewApplicationCodeAddress As Integer = &H9800
+    Private ProcessFlashStartAddressOffset As Integer = STM32_STARTING_FLASH_ADDRESS
+    Private NewApplicationCodeAddress As Integer = Stm32F0NewApplicationCodeAddress
     Private FirmwareStringAddress As Integer = &HA000
 
     <Serializable>
@@ -350,8 +350,8 @@ Public Class MissionCommInterfaceSelectionAdapter
         'Prepare the flash sectors
         BootloaderPrepareFlashSectors()
 
-        Dim CurrentWriteFlashPacket As New sFlashReadPacket With {.Buffer = New Byte(0 To 63) {}}
-        Dim BytesToWriteInThisPacket As UInt32 = 64
+        Dim CurrentWriteFlashPacket As New sFlashReadPacket With {.Buffer = New Byte(0 To PACKET_SIZE - 1) {}}
+        Dim BytesToWriteInThisPacket As UInt32 = PACKET_SIZE
         ' Programming runs from 0x08009800 to 0x08020000 (flash start plus FlashSize); nothing
         ' below offset 0x9800 is written. That is 92160 bytes, 1440 full packets.
         Dim AddressToWriteFrom As UInt32 = ProcessFlashStartAddressOffset + NewApplicationCodeAddress
@@ -385,12 +385,12 @@ Public Class MissionCommInterfaceSelectionAdapter
                     SendBinaryCommandWithRetry(sInstruction.CMD_PROGRAM_PAGE, CurrentWriteFlashPacket, (Marshal.SizeOf(CurrentWriteFlashPacket.Address) + BytesToWriteInThisPacket), ProgramPageCommandSuccess)
                     'Increment the AddressToWriteFrom by the number of bytes written in the previous packet
                     AddressToWriteFrom += BytesToWriteInThisPacket
-                    BytesToWriteInThisPacket = 64
+                    BytesToWriteInThisPacket = PACKET_SIZE
                 End If
             Else
                 'If it was all FFs, then we just skip sending it.  It is already erased.
                 AddressToWriteFrom += BytesToWriteInThisPacket
-                BytesToWriteInThisPacket = 64
+                BytesToWriteInThisPacket = PACKET_SIZE
             End If
 
             'Tell the user where the firmware update is at

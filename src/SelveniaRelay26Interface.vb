@@ -123,8 +123,8 @@ Public Class SelveniaRelay26Interface
     ''' </summary>
     Private AdapterType As SByte = -1
     Private FlashSize As Integer = 128 * 1024
-    Private ProcessFlashStartAddressOffset As Integer = &H8000000
-    Private NewApplicationCodeAddress As Integer = &H9800
+    Private ProcessFlashStartAddressOffset As Integer = STM32_STARTING_FLASH_ADDRESS
+    Private NewApplicationCodeAddress As Integer = Stm32F0NewApplicationCodeAddress
     Private FirmwareStringAddress As Integer = &HA000
     Private PrepareFlashCommandSuccess As Boolean = False
     Private ProgramPageCommandSuccess As Boolean = False
@@ -309,9 +309,9 @@ Public Class SelveniaRelay26Interface
 
 
         BlockHeader = New sFlashReadPacket
-        BlockHeader.Buffer = New Byte(63) {}              'Set each buffer to 64 bytes
+        BlockHeader.Buffer = New Byte(PACKET_SIZE - 1) {}              'Set each buffer to 64 bytes
 
-        BlockSize = 64
+        BlockSize = PACKET_SIZE
         ' Programming covers &H8009800 up to &H801FFFF. Bytes of the image below
         ' NewApplicationCodeAddress are never sent.
         BaseAddress = ProcessFlashStartAddressOffset + NewApplicationCodeAddress
@@ -340,11 +340,11 @@ Public Class SelveniaRelay26Interface
                     SendBinaryCommandWithRetry(sInstruction.CMD_PROGRAM_PAGE, BlockHeader, (Marshal.SizeOf(Of UInt32)(BlockHeader.Address) + BlockSize), ProgramPageCommandSuccess)
                     BaseAddress += BlockSize  'Next block location
                     ' After each block is sent, the next block starts again at the full 64 bytes.
-                    BlockSize = 64
+                    BlockSize = PACKET_SIZE
                 End If
             Else
                 BaseAddress += BlockSize  'Next block location
-                BlockSize = 64
+                BlockSize = PACKET_SIZE
             End If
             ' Progress is measured from the flash start, not from the first written address. At
             ' &H8009800 it reads 38912 / 131072, which is about 30%. The last block gives 100%.
