@@ -138,9 +138,10 @@ Public Class MiniWaveguideSwitchControl
 
     Private Sub UpdateLabelsAndControlsTimerTickHandler(Sender As Object, e As EventArgs) Handles UpdateLabelsAndControlsTimer.Tick
 
-        ' Static locals in an instance method persist per control instance across ticks. i counts
-        ' ticks spent waiting for the device to confirm auto-switching.
-        Static i As Byte = 0
+        ' Static locals in an instance method persist per control instance across ticks.
+        ' TicksAwaitingAutoSwitch counts ticks spent waiting for the device to confirm
+        ' auto-switching.
+        Static TicksAwaitingAutoSwitch As Byte = 0
         Static LastTickWasFinished As Boolean = False
         Dim AutoSwitchMode As Boolean = False
 
@@ -186,7 +187,7 @@ Public Class MiniWaveguideSwitchControl
 
             ' This causes the switch count to be written every 250mSec*(4+1) = 1.25 seconds or so
             ' If we do it every tick should be fine (255 count vs 4 max count of a byte timer)
-            i = 0
+            TicksAwaitingAutoSwitch = 0
             ControlIsInitialized = True
 
             ' Clear this flag since when we reset the controls after a firmware upgrade dismissal and not need to 
@@ -284,17 +285,17 @@ Public Class MiniWaveguideSwitchControl
             If AutoSwitchControlEnableCheckBox.Checked = True Then
 
                 ' Force to false after 1 second
-                If i < 4 Then
+                If TicksAwaitingAutoSwitch < 4 Then
 
                     ' Do nothing if < 4*250, i.e. 1000mSec,
                     ' then disable the auto switch enable checkbox value
-                    i += 1
+                    TicksAwaitingAutoSwitch += 1
 
                 Else
 
-                    ' The box stays checked while the device still reports auto mode off. i resets
-                    ' to 0 whenever auto mode is on. The guard stops the uncheck from sending
-                    ' EnableAutomaticSwitchFunction(False).
+                    ' The box stays checked while the device still reports auto mode off.
+                    ' TicksAwaitingAutoSwitch resets to 0 whenever auto mode is on. The guard stops
+                    ' the uncheck from sending EnableAutomaticSwitchFunction(False).
                     ControlIsInitialized = False
                     AutoSwitchControlEnableCheckBox.Checked = False
                     ControlIsInitialized = True
@@ -325,7 +326,7 @@ Public Class MiniWaveguideSwitchControl
                                                NextAutoSwitchTimeSpan.ToString())
 
             ' Auto mode is confirmed, so the wait for confirmation starts over.
-            i = 0
+            TicksAwaitingAutoSwitch = 0
 
         End If
 
@@ -515,7 +516,7 @@ Public Class MiniWaveguideSwitchControl
     Private Sub AdapterStatusColorsSplitContainerPanel1MouseHoverHandler(sender As Object, e As EventArgs) Handles AdapterStatusColorsSplitContainer.Panel1.MouseHover
         If IsNothing(AdapterInterface) Then Exit Sub
 
-        Dim Temp = CType(sender, SplitterPanel)
+        Dim TargetPanel = CType(sender, SplitterPanel)
 
         ' Update Status based tooltop if the lest expected occures
         SettingsToolTip.ToolTipTitle = ""
@@ -524,13 +525,13 @@ Public Class MiniWaveguideSwitchControl
         ' Fault".
         If (AdapterInterface.Config.Status.Flags >> 3) And 1 Then
             ' If Low Voltage Fault, show fault
-            SettingsToolTip.SetToolTip(Temp, String.Format("{1}{0}{0}{2}",
+            SettingsToolTip.SetToolTip(TargetPanel, String.Format("{1}{0}{0}{2}",
                                                            vbNewLine,
                                                            "Double Click to Identify Adapter",
                                                            "Low Voltage Fault"))
         Else
 
-            SettingsToolTip.SetToolTip(Temp, "Double Click to Identify Adapter")
+            SettingsToolTip.SetToolTip(TargetPanel, "Double Click to Identify Adapter")
         End If
 
     End Sub

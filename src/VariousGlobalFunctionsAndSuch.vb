@@ -382,15 +382,15 @@ Module VariousGlobalFunctionsAndSuch
     End Sub
 
     Function IsAnAllFFFirmwarePacket(ByRef pBuffer() As Byte, ByVal Length As UInteger) As Boolean
-        Dim FoundNotOneF As Integer = 0
+        Dim FFByteCount As Integer = 0
         For i As Integer = 0 To Length - 1
             If pBuffer(i) = &HFF Then
-                FoundNotOneF += 1
+                FFByteCount += 1
             Else
                 Exit For
             End If
         Next i
-        If FoundNotOneF = Length Then Return True
+        If FFByteCount = Length Then Return True
         Return False
     End Function
 
